@@ -5,14 +5,11 @@ Imports Microsoft.Office.Interop.Excel.XlChartType
 Imports adodb
 Imports gregn6Lib
 
-<Guid("35e7d250-8e7b-44f6-bed2-8f9d866abd02")>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(A_sh9.ClassId, A_sh9.InterfaceId, A_sh9.EventsId)>
 Partial Public Class A_sh9
 
     ''' <summary>
-    ''' Must equal the Guid attribute above; changing any of these IDs breaks existing COM
-    ''' registrations and clients.
+    ''' Changing any of these IDs breaks existing COM registrations and clients.
     ''' </summary>
     Public Const ClassId As String = "35e7d250-8e7b-44f6-bed2-8f9d866abd02"
     Public Const InterfaceId As String = "6928be37-6886-405e-913f-08c05aa4340e"

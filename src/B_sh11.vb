@@ -242,7 +242,7 @@ Public Class B_sh11
                             Exit Sub
                         End If
                         sqlIX = ""
-                        ' Each field is passed to SQL_ALROREL as "column{Wvalue}|", for example
+                        ' Each field is passed to SQL_CHISHENGLONG as "column{Wvalue}|", for example
                         ' "联系人{Wabc}|".
                         sqlIX = sqlIX & "仓库名称{W" & arr(i, Zbt("仓库名称", d)) & "}|"
 
@@ -255,11 +255,11 @@ Public Class B_sh11
                         '以下是插入数据代码
                         If Val(arr(i, 2)) = 0 Then
 
-                            SQL = SQL_ALROREL("插入", sqlIX, "仓库信息")
+                            SQL = SQL_CHISHENGLONG("插入", sqlIX, "仓库信息")
 
                         Else
 
-                            SQL = SQL_ALROREL("更新", sqlIX, "仓库信息") & "where  ID=" & Val(arr(i, 2))
+                            SQL = SQL_CHISHENGLONG("更新", sqlIX, "仓库信息") & "where  ID=" & Val(arr(i, 2))
                         End If
                         If SQL = "Error" Then
                             Exit Sub

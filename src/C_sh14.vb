@@ -108,7 +108,7 @@ Imports ADODB
                     Dim SQLTXT As String
                     On Error GoTo ERROR11
                     Dim cnnConnection As New Connection
-                    If cnnConnection.State = ConnectionStateEnum.adStateClosed Then cnnConnection.Open(SQL_mk.strCn)
+                    If cnnConnection.State = ObjectStateEnum.adStateClosed Then cnnConnection.Open(SQL_mk.strCn)
                     cnnConnection.BeginTrans()
                     For i = 2 To UBound(editxls)
                         If editxls(i, 1) = "√" Then
@@ -118,9 +118,9 @@ Imports ADODB
                             SQLTXT = SQLTXT & "密码{W" & EncriptStr(editxls(i, ZDY_mk.Zbt("密码", TexT)), "10") & "}|"
                             SQLTXT = SQLTXT & "描述说明{W" & editxls(i, ZDY_mk.Zbt("描述说明", TexT)) & "}|"
                             If Val(editxls(i, 2)) = 0 Then
-                                SQL = SQL_ALROREL("插入", SQLTXT, "操作员")
+                                SQL = SQL_CHISHENGLONG("插入", SQLTXT, "操作员")
                             Else
-                                SQL = SQL_ALROREL("更新", SQLTXT, "操作员") & "where  ID=" & Val(editxls(i, 2))
+                                SQL = SQL_CHISHENGLONG("更新", SQLTXT, "操作员") & "where  ID=" & Val(editxls(i, 2))
                             End If
                             If SQL = "Error" Then Exit Sub
                             cnnConnection.Execute(SQL)
@@ -139,7 +139,7 @@ ERROR11:
                         Call CZ("<%刷新%>")
                     Else
                         cnnConnection.RollbackTrans()
-                        If cnnConnection.State = ConnectionStateEnum.adStateOpen Then cnnConnection.Close()
+                        If cnnConnection.State = ObjectStateEnum.adStateOpen Then cnnConnection.Close()
                         If Err.Number = -2147467259 Then
                             MsgBox(" 与数据库失去链接！无法获取数据", vbExclamation)
                         Else

@@ -216,7 +216,7 @@ Partial Public Class C_sh17
                         DHT &= " SELECT  ID, '出货' as 类型,出货单位 as 往来单位 ,联系人,联系电话,单位地址  FROM   出货单位  "
                         DHT &= "  ) A where ID=" & Val(Split(G, "|")(0)) & " and 类型='" & Replace(Split(G, "|")(1), "'", "''") & "'"
 
-                        If SQL_mk.XSQL(DHT, False) = False Then Return
+                        If SQL_mk.XSQL(DHT, False, Nothing) = False Then Return
                         If TypeName(SQL_mk.arr) = "Nothing" Then Return
                         For I = 0 To UBound(SQL_mk.arr, 2)
                             .range("D3").Value = SQL_mk.arr(SQL_mk.ZSQL("往来单位"), I)

@@ -283,13 +283,13 @@ Public Class C_sh18
                         ' Drops the trailing comma. Example: "'A1','B2'," becomes "'A1','B2'".
                         PDA = Mid(PDA, 1, Len(PDA) - 1)
                         ' SSA lists the columns to set, one name{...} entry each closed by "|",
-                        ' for SQL_ALROREL.
+                        ' for SQL_CHISHENGLONG.
                         SSA = SSA & "审核人{W" & vbt.Sheets("Sheet3").range("C1").Value & "}|"
                         SSA = SSA & "审核时间{X" & QRf("系统时间") & "}|"
                         SSA = SSA & "单据状态{W已作废}|"
                         ' The status test is repeated in SQL so an order whose status changed
                         ' after the sheet was read is left untouched.
-                        SQL = SQL_ALROREL("更新", SSA, "出库明细") & " where 单据编号 in (" & PDA & ")  and (单据状态='已审核' or 单据状态='待审核')"
+                        SQL = SQL_CHISHENGLONG("更新", SSA, "出库明细") & " where 单据编号 in (" & PDA & ")  and (单据状态='已审核' or 单据状态='待审核')"
                         If SSQL(SQL) = False Then Exit Sub
                         RZ = "作废出库单[" & Replace(Replace(PDA, "or", ","), "'", "") & "]"
                         Journal(RZ)
@@ -316,7 +316,7 @@ Public Class C_sh18
                         SSA = SSA & "审核人{W }|"
                         SSA = SSA & "审核时间{X}|"
                         SSA = SSA & "单据状态{W待审核}|"
-                        SQL = SQL_ALROREL("更新", SSA, "出库明细") & " where 单据编号 in (" & PDA & ")  and (单据状态='已审核' or 单据状态='已作废')"
+                        SQL = SQL_CHISHENGLONG("更新", SSA, "出库明细") & " where 单据编号 in (" & PDA & ")  and (单据状态='已审核' or 单据状态='已作废')"
                         If SSQL(SQL) = False Then Exit Sub
                     End If
                     Call CZ("<%刷新%>")
@@ -342,7 +342,7 @@ Public Class C_sh18
                         SSA = SSA & "审核人{W" & vbt.Sheets("Sheet3").range("C1").Value & "}|"
                         SSA = SSA & "审核时间{X" & QRf("系统时间") & "}|"
                         SSA = SSA & "单据状态{W已审核}|"
-                        SQL = SQL_ALROREL("更新", SSA, "出库明细") & " where 单据编号 in (" & PDA & ")  and (单据状态='待审核' or 单据状态='已作废')"
+                        SQL = SQL_CHISHENGLONG("更新", SSA, "出库明细") & " where 单据编号 in (" & PDA & ")  and (单据状态='待审核' or 单据状态='已作废')"
                         If SSQL(SQL) = False Then Exit Sub
                         RZ = "审核出库单[" & Replace(Replace(PDA, "or", ","), "'", "") & "]"
                         Journal(RZ)

@@ -5,7 +5,7 @@ Module SQL_mk
     Public rs As New ADODB.Recordset
     Public username
     Public password
-    Public ZdC As String, arr, brr, count As Integer '   数据库字段全称
+    Public ZdC As String, arr As Object, brr As Object, count As Integer '   数据库字段全称
     Private vbt
 
     Function SJK()
@@ -92,7 +92,7 @@ Module SQL_mk
         End With
     End Function
 
-    Function XSQL(SQL As String, s As Boolean, DX) As Object
+    Function XSQL(SQL As String, s As Boolean, DX As Object) As Object
         Dim i As Integer
         XSQL = False
         ZdC = ""

@@ -8,7 +8,7 @@ Module YZM_mk
         '//
         Dim ypStr As String
         Dim YZMS As String
-        ypStr = UCase(MD5_mk2.MD5(YP_mk.YP(), 16))
+        ypStr = UCase(MD5_mk2.MD5(ZDY_mk.key(), 16))
         YZMS = UCase(MD5_mk2.MD5(ypStr & "LINHAOYU", 16))
         ' A is compared without UCase, so a lowercase code never matches and the result stays
         ' False.
