@@ -150,7 +150,7 @@ Public Class A_Sh8
                         ' The message converts the array index to a sheet row, so I=3 is reported
                         ' as row 7.
                         If CStr(crr(I, Zbt("类别名称", X1))) = "" Then
-                            MsgBox("第" & I + 4 & "行类别名称是必填项！") : shts.Cells(I + 4, Zbt("类别名称", X1)).Select() : cn.RollbackTrans() : Exit Sub
+                            MsgBox("第" & I + 4 & "行类别名称是必填项！") : shts.Cells(I + 4, Zbt("类别名称", X1) + 3).Select() : cn.RollbackTrans() : Exit Sub
                         End If
                         Sqlstr = ""
                         Sqlstr = Sqlstr & "类别名称{W" & crr(I, Zbt("类别名称", X1)) & "}|"

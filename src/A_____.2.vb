@@ -64,9 +64,9 @@ Public Class A_扫码窗口
                     Dim SC As New A_货物信息
                     Select Case GZB
                         Case = "Sheet9"
-                            SC.DX("", ROW, A)
+                            SC.DX("入库单", ROW, A)
                         Case = "Sheet17"
-                            SC.DX("", ROW, A)
+                            SC.DX("出库单", ROW, A)
                     End Select
                 End If
             End If

@@ -66,13 +66,13 @@ Public Class A_sh1
             End If
             If TypeName(arr) = "Nothing" Then Exit Sub
             Dim jcz$ = "登录系统"
+            vbt.Sheets("sheet3").Range("C1").Value = CStr(.Range("I9").Value)
             Call Journal(jcz)
             Call J()
             ' The password cell is cleared only after a successful login; a failed attempt leaves
             ' it filled.
             .Range("i11").Value = ""
             Call s()
-            vbt.Sheets("sheet3").Range("C1").Value = CStr(.Range("I9").Value)
             vbt.Sheets("sheet2").Select
             Call J()
             vbt.Sheets("sheet2").Range("B1").Value = "当前操作员：" & .Range("I9").Value

@@ -302,7 +302,7 @@ Public Class A_sh2
                 HW1 &= "  ,IIf((sum(当前库存) < 最高库存 AND"
                 HW1 &= " sum(当前库存)  > 最低库存) OR "
                 HW1 &= " (最高库存 = 0 AND 最低库存 = 0) , '正常' ,IIF( sum(当前库存)  > 最高库存 AND 最高库存 > 0 , '过高' ,IIF( sum(当前库存)  < 最低库存 AND"
-                HW1 &= " 最低库存 > 0 , '过低' )) ) AS  库存报警 "
+                HW1 &= " 最低库存 > 0 , '过低' ,null)) ) AS  库存报警 "
             Case "SQL2008", "SQLite3"
                 HW1 &= " , (CASE WHEN (sum(当前库存)  < 最高库存 AND"
                 HW1 &= " sum(当前库存)  > 最低库存) OR"

@@ -179,7 +179,7 @@ Public Class A_sh4
                         WHER = ""
                         If CStr(BJ(I, Zbt("供货单位", SC))) = "" Then
                             MsgBox("第" & CStr(I + 4) & "行供货单位是必填项！")
-                            SHT3.Cells(I + 4, Zbt("供货单位", SC)).Select()
+                            SHT3.Cells(I + 4, Zbt("供货单位", SC) + 3).Select()
                             VBcn.RollbackTrans()
                             Exit Sub
                         End If

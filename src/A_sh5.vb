@@ -226,7 +226,7 @@ Public Class A_sh5
                             If CStr(r(i_temp, ZDY_mk.Zbt("货物编号", bgbh_ZD))) = "" Then
                                 ' Array row to sheet row, e.g. array row 3 is reported as row 7.
                                 MsgBox("第" & i_temp + 4 & "行货物编号是必填项！")
-                                Dcell.Cells(i_temp + 4, ZDY_mk.Zbt("货物编号", bgbh_ZD)).Select
+                                Dcell.Cells(i_temp + 4, ZDY_mk.Zbt("货物编号", bgbh_ZD) + 3).Select
                                 RS.RollbackTrans()
                                 Exit Sub
                             End If

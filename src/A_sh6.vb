@@ -185,7 +185,7 @@ Public Class A_sh6
                                 bcsql = ""
                                 If CStr(aryVal(i, ZDY_mk.Zbt("姓名", sheetname))) = "" Then
                                     MsgBox("第" & i + 4 & "行姓名是必填项！")
-                                    .Cells(i + 4, ZDY_mk.Zbt("姓名", sheetname)).Select()
+                                    .Cells(i + 4, ZDY_mk.Zbt("姓名", sheetname) + 3).Select()
                                     conn.RollbackTrans() '事务回滚
                                     Exit Sub
                                 End If

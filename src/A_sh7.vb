@@ -162,7 +162,7 @@ Public Class A_sh7
                                 ' nothing written.
                                 If CStr(Shuju(i, ZDY_mk.Zbt("类别名称", Zd))) = "" Then
                                     MsgBox("第" & i + 4 & "行类别名称是必填项！")
-                                    .Cells(i + 4, ZDY_mk.Zbt("类别名称", Zd)).Select()
+                                    .Cells(i + 4, ZDY_mk.Zbt("类别名称", Zd) + 3).Select()
                                     cnn.RollbackTrans()
                                     Exit Sub
                                 End If

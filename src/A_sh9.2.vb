@@ -71,7 +71,7 @@ Partial Public Class A_sh9
                         xls.Quit()
                         Dim C As New C_批量导入明细
                         With C
-                            .DX(arr, "")
+                            .DX(arr, "入库单")
                             .ShowDialog()
                         End With
                     End If
@@ -180,8 +180,8 @@ Partial Public Class A_sh9
                     If MsgBox("是否要删除单据[" & .range("m2").Value & "],删除无法恢复？", MsgBoxStyle.YesNo) <> 6 Then Exit Sub
                     SQL = " " & " delete from 入库明细 where 单据编号 in ('" & Replace(CStr(.range("m2").Value), "'", "''") & "') "
                     If SQL_mk.SSQL(SQL) = False Then Exit Sub
-                    ANN("<%添加%>")
                     ZDY_mk.RZ = "删除入库单[" & .range("m2").Value & "]"
+                    ANN("<%添加%>")
                     SQL_mk.Journal(ZDY_mk.RZ)
                     MsgBox("删除成功！", MsgBoxStyle.Information)
                 End With

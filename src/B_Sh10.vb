@@ -171,7 +171,7 @@ Public Class B_Sh10
                             If CStr(EXCELH(i, Zbt("出货单位", A0))) = "" Then
                                 ' i+4 converts the array row back to the sheet row the user sees.
                                 MsgBox("第" & i + 4 & "行出货单位是必填项！")
-                                .Cells(i + 4, Zbt("出货单位", A0)).Select()
+                                .Cells(i + 4, Zbt("出货单位", A0) + 3).Select()
                                 ADOCMD.RollbackTrans()
                                 Exit Sub
                             End If

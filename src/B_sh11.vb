@@ -97,7 +97,7 @@ Public Class B_sh11
                     查询条件信息 = 查询条件信息 & "  and  联系电话  like '%" & Replace(SHt.range("B8").Value, "'", "''") & "%' "
                 End If
                 If Not SHt.range("B9").Value = "" Then
-                    查询条件信息 = 查询条件信息 & "  and  单位地址  like '%" & Replace(SHt.range("B9").Value, "'", "''") & "%' "
+                    查询条件信息 = 查询条件信息 & "  and  仓库地址  like '%" & Replace(SHt.range("B9").Value, "'", "''") & "%' "
                 End If
 
                 If Not SHt.range("B10").Value = "" Then
@@ -237,7 +237,7 @@ Public Class B_sh11
                         ' and the transaction is rolled back before leaving.
                         If CStr(arr(i, Zbt("仓库名称", d))) = "" Then
                             MsgBox("第" & i + 4 & "行仓库名称是必填项！")
-                            sh.Cells(i + 4, Zbt("仓库名称", d)).Select()
+                            sh.Cells(i + 4, Zbt("仓库名称", d) + 3).Select()
                             Conn.RollbackTrans()   ' 回滚
                             Exit Sub
                         End If

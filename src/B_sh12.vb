@@ -291,7 +291,7 @@ Public Class B_sh12
                         Exit Sub
                     End If
                     sheet = Nothing
-                    If MsgBox("是否要反审勾选的单据？" & vbLf & "注：该操作系统只能作废【单据状态为已审核与待审核】的单据" & vbLf & vbLf & "是否继续！", vbYesNo) <> vbYes Then Exit Sub
+                    If MsgBox("是否要作废勾选的单据？" & vbLf & "注：该操作系统只能作废【单据状态为已审核与待审核】的单据" & vbLf & vbLf & "是否继续！", vbYesNo) <> vbYes Then Exit Sub
                     ' Start at 2 to skip the header row of A1.
                     For i = 2 To UBound(A1)
                         If A1(i, 1) = "√" And (A1(i, Zbt("单据状态", r)) = "已审核" Or A1(i, Zbt("单据状态", r)) = "待审核") Then
@@ -299,7 +299,7 @@ Public Class B_sh12
                             ss2 = ss2 & "D" & i + 4 & ":" & "R" & i + 4 & ","
                         End If
                     Next
-                    If ss1 = "" Then MsgBox("暂无可反审数据！", vbExclamation) : Exit Sub
+                    If ss1 = "" Then MsgBox("暂无可作废数据！", vbExclamation) : Exit Sub
                     If ss1 <> "" Then
                         ' Drops the trailing comma before the list goes into IN (...).
                         ss1 = Mid(ss1, 1, Len(ss1) - 1)

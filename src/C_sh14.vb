@@ -112,7 +112,7 @@ Imports ADODB
                     cnnConnection.BeginTrans()
                     For i = 2 To UBound(editxls)
                         If editxls(i, 1) = "√" Then
-                            If CStr(editxls(i, ZDY_mk.Zbt("操作员", TexT))) = "" Then MsgBox("第" & i + 4 & "行操作员是必填项！") : .Cells(i + 4, ZDY_mk.Zbt("操作员", TexT)).Select() : cnnConnection.RollbackTrans() : Exit Sub
+                            If CStr(editxls(i, ZDY_mk.Zbt("操作员", TexT))) = "" Then MsgBox("第" & i + 4 & "行操作员是必填项！") : .Cells(i + 4, ZDY_mk.Zbt("操作员", TexT) + 3).Select() : cnnConnection.RollbackTrans() : Exit Sub
                             SQLTXT = ""
                             SQLTXT = SQLTXT & "操作员{W" & editxls(i, ZDY_mk.Zbt("操作员", TexT)) & "}|"
                             SQLTXT = SQLTXT & "密码{W" & EncriptStr(editxls(i, ZDY_mk.Zbt("密码", TexT)), "10") & "}|"
@@ -153,7 +153,7 @@ ERROR11:
                     If MsgBox("是否要删除勾选的内容行？", vbYesNo) = vbNo Then Exit Sub
                     For i = 2 To UBound(editxls)
                         If editxls(i, 1) = "√" Then
-                            If editxls(i, 2) <> "" Then IDS = IDS & Val(editxls(i, 2)) & ","
+                            If Val(editxls(i, 2)) <> 0 Then IDS = IDS & Val(editxls(i, 2)) & ","
                             QX = "true"
                             With vbt.ActiveSheet
                                 If Rng Is Nothing Then
@@ -214,7 +214,6 @@ ERROR11:
                     s()
                     sheets_BeforeDoubleClick = True
                 End If
-            End If
             i = TargetRow
             If i < 6 Then Exit Function
             J()
@@ -233,6 +232,7 @@ ERROR11:
                 sheets_BeforeDoubleClick = True
             End If
             s()
+            End If
         End With
         Exit Function
 ERROR1:

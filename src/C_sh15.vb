@@ -157,7 +157,7 @@ Public Class C_sh15
 
                 Next
 
-                .range("F6").Resize(UBound(arr2, 1), 12) = arr2
+                .range("F6").Resize(UBound(arr2, 1) + 1, 12) = arr2
 
                 With .Range("D5:P" & .Range("F65000").End(3).Row)
                     .Borders.LineStyle = 1
@@ -168,7 +168,7 @@ Public Class C_sh15
                     .NumberFormatLocal = "@"
                 End With
 
-                With .Range(CNtoW(Zbt("查看", d) + 3) & "6:" & CNtoW(Zbt("打印", d) + 3) & UBound(arr2, 1) + 5)
+                With .Range(CNtoW(Zbt("查看", d) + 3) & "6:" & CNtoW(Zbt("打印", d) + 3) & UBound(arr2, 1) + 6)
                     ' Type 1 with operator 3 is a cell-value-equals rule. Each new rule is raised
                     ' to first priority, so FormatConditions(1) is always the one just added. The
                     ' √ rule added next ends up above this grey rule for empty cells.
@@ -181,7 +181,7 @@ Public Class C_sh15
                     End With
                 End With
 
-                With .Range(CNtoW(Zbt("查看", d) + 3) & "6:" & CNtoW(Zbt("打印", d) + 3) & UBound(arr2, 1) + 5)
+                With .Range(CNtoW(Zbt("查看", d) + 3) & "6:" & CNtoW(Zbt("打印", d) + 3) & UBound(arr2, 1) + 6)
                     .FormatConditions.Add(Type:=1, Operator:=3, Formula1:="=""√""")
                     .FormatConditions(.FormatConditions.count).SetFirstPriority()
                     With .FormatConditions(1).Interior
@@ -314,7 +314,7 @@ dal:
                     J()
                     '使全不选
                     .range("D5").Value = "全选"
-                    For I = 6 To .Range("E65300").End(3).Row
+                    For I = 6 To .Range("F65300").End(3).Row
                         '背景
                         .Range("D" & I & ":" & "P" & I).Interior.ColorIndex = 0
                         .Range("D" & I & ":" & "P" & I).Locked = True
@@ -327,7 +327,7 @@ dal:
                         J()
                         '全选
                         .range("D5").Value = "反选"
-                        For I = 6 To .Range("E65300").End(3).Row
+                        For I = 6 To .Range("F65300").End(3).Row
                             '背景
                             .Range("D" & I & ":" & "P" & I).Interior.ColorIndex = 37
                             For K = 8 To 16

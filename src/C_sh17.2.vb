@@ -67,7 +67,7 @@ Partial Public Class C_sh17
 
                             With CPJCSL
 
-                                .DX(brr, "")
+                                .DX(brr, "出库单")
                                 .ShowDialog()
                             End With
                         End If
@@ -147,8 +147,8 @@ Partial Public Class C_sh17
                         If MsgBox("是否要删除单据[" & .range("m2").Value & "],删除无法恢复？", MsgBoxStyle.YesNo) <> vbYes Then Exit Sub
                         DHT = "  delete from 出库明细 where 单据编号 in ('" & Replace(.range("m2").Value, "'", "''") & "') "
                         If SQL_mk.SSQL(DHT) = False Then Return
-                        Call ANN("<%添加%>")
                         ZDY_mk.RZ = "删除出库单[" & .range("m2").Value & "]"
+                        Call ANN("<%添加%>")
                         SQL_mk.Journal(ZDY_mk.RZ)
                         MsgBox("删除成功！", vbInformation)
                     End With

@@ -51,6 +51,7 @@ Partial Public Class C_sh17
                     SheetsN.Cells(Shhs + H, "L") = SQL_mk.arr(SQL_mk.ZSQL("条码"), H)
                     SheetsN.Cells(Shhs + H, "I") = 1
                     SheetsN.Cells(Shhs + H, "H").Value = SQL_mk.arr(SQL_mk.ZSQL("出库价"), H)
+                    SheetsN.Cells(Shhs + H, "J").Value = SQL_mk.arr(SQL_mk.ZSQL("出库价"), H)
                     SheetsN.Cells(Shhs + H, "M").Value = SQL_mk.arr(SQL_mk.ZSQL("备注信息"), H)
                 Next     H
      

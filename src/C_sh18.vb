@@ -269,7 +269,7 @@ Public Class C_sh18
                     With vbt.ActiveSheet
                         If QuanXian("出库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation) : Exit Sub
                     End With
-                    If MsgBox("是否要反审勾选的单据？" & vbLf & "注：该操作系统只能作废【单据状态为已审核与待审核】的单据" & vbLf & vbLf & "是否继续！", vbYesNo) <> vbYes Then Exit Sub
+                    If MsgBox("是否要作废勾选的单据？" & vbLf & "注：该操作系统只能作废【单据状态为已审核与待审核】的单据" & vbLf & vbLf & "是否继续！", vbYesNo) <> vbYes Then Exit Sub
                     ' The loop starts at 2 to skip the header row. Rows with a blank order number
                     ' are not sent.
                     For i = 2 To UBound(IL)
@@ -278,7 +278,7 @@ Public Class C_sh18
                             WZA = WZA & "D" & i + 4 & ":R" & i + 4 & ","
                         End If
                     Next
-                    If PDA = "" Then MsgBox("暂无可反审数据！", vbExclamation) : Exit Sub
+                    If PDA = "" Then MsgBox("暂无可作废数据！", vbExclamation) : Exit Sub
                     If PDA <> "" Then
                         ' Drops the trailing comma. Example: "'A1','B2'," becomes "'A1','B2'".
                         PDA = Mid(PDA, 1, Len(PDA) - 1)
