@@ -217,7 +217,7 @@ Namespace Microsoft.Office.Interop.Excel
                     Case "format" : sh.GetRange(f(1)).NumberFormat = f(2)
                     Case "unlock" : sh.GetRange(f(1)).Locked = False
                     Case "value" : sh.GetRange(f(1)).Value = If(f.Length > 2, f(2), "")
-                    Case "width" : sh.X.Columns(f(1)).Width = Val(f(2))
+                    Case "width" : sh.X.Columns(If(f(1).Contains(":"), f(1), f(1) & ":" & f(1))).Width = Val(f(2))
                     Case "shape"
                         Dim s As New Shape With {.Name = f(1)}
                         s.TextFrame.Characters.Text = If(f.Length > 2, f(2), "")
@@ -356,7 +356,6 @@ Namespace Microsoft.Office.Interop.Excel
                            Optional AllowInsertingHyperlinks As Object = False, Optional AllowDeletingColumns As Object = False,
                            Optional AllowDeletingRows As Object = False, Optional AllowSorting As Object = False,
                            Optional AllowFiltering As Object = False, Optional AllowUsingPivotTables As Object = False)
-            If Prot IsNot Nothing Then Return
             Prot = New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
                 {"Password", If(Password, "")}, {"Contents", Contents}, {"DrawingObjects", DrawingObjects},
                 {"AllowFormattingCells", AllowFormattingCells}, {"AllowFormattingColumns", AllowFormattingColumns},
@@ -558,7 +557,9 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
         Public Property ColorIndex As Object
             Get
-                Return _index
+                If R Is Nothing Then Return _index
+                Dim c = R.First.Style.Fill.BackgroundColor
+                Return If(c.ColorType = XLColorType.Indexed AndAlso c.Indexed > 7 AndAlso c.Indexed < 64, c.Indexed - 7, -4142)
             End Get
             Set(value As Object)
                 _index = value
@@ -623,10 +624,12 @@ Namespace Microsoft.Office.Interop.Excel
         Implements IConvertible, IEnumerable
         Friend ReadOnly Sheet As Worksheet
         Friend ReadOnly Areas As List(Of Integer())
+        Private ReadOnly Kind As Integer ' 0 cells, 1 rows, 2 columns: what Count counts
 
-        Friend Sub New(sheet As Worksheet, areas As IEnumerable(Of Integer()))
+        Friend Sub New(sheet As Worksheet, areas As IEnumerable(Of Integer()), Optional kind As Integer = 0)
             Me.Sheet = sheet
             Me.Areas = areas.ToList()
+            Me.Kind = kind
         End Sub
 
         Private ReadOnly Property A0 As Integer()
@@ -705,7 +708,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Rows(Optional RowIndex As Object = Nothing) As Range
             Get
-                If RowIndex Is Nothing Then Return New Range(Sheet, {A0})
+                If RowIndex Is Nothing Then Return New Range(Sheet, {A0}, 1)
                 Dim r = A0(0) + CInt(RowIndex) - 1
                 Return Sheet.Rect(r, A0(1), r, A0(3))
             End Get
@@ -713,7 +716,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Columns(Optional ColumnIndex As Object = Nothing) As Range
             Get
-                If ColumnIndex Is Nothing Then Return New Range(Sheet, {A0})
+                If ColumnIndex Is Nothing Then Return New Range(Sheet, {A0}, 2)
                 If TypeOf ColumnIndex Is String Then
                     Dim p = CStr(ColumnIndex).Split(":"c)
                     Return Sheet.Rect(A0(0), A0(1) + ColNum(p(0)) - 1, A0(2), A0(1) + ColNum(p(p.Length - 1)) - 1)
@@ -725,7 +728,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Count As Integer
             Get
-                Return Areas.Sum(Function(a) (a(2) - a(0) + 1) * (a(3) - a(1) + 1))
+                Return Areas.Sum(Function(a) If(Kind = 2, 1, a(2) - a(0) + 1) * If(Kind = 1, 1, a(3) - a(1) + 1))
             End Get
         End Property
 
@@ -822,26 +825,30 @@ Namespace Microsoft.Office.Interop.Excel
                 Return arr
             End Get
             Set(value As Object)
-                Dim arr = TryCast(value, Array)
-                For Each p In Coords()
-                    If Sheet.ProtectContents AndAlso Sheet.X.Cell(p(0), p(1)).Style.Protection.Locked Then Fail("The cell or chart you're trying to change is on a protected sheet.")
-                Next
-                For Each a In Areas
-                    For r = a(0) To a(2)
-                        For c = a(1) To a(3)
-                            If arr Is Nothing Then
-                                Typed(Sheet.X.Cell(r, c), value)
-                            ElseIf arr.Rank = 1 Then
-                                If c - a(1) < arr.Length Then Typed(Sheet.X.Cell(r, c), arr.GetValue(arr.GetLowerBound(0) + c - a(1)))
-                            ElseIf r - a(0) < arr.GetLength(0) AndAlso c - a(1) < arr.GetLength(1) Then
-                                Typed(Sheet.X.Cell(r, c), arr.GetValue(arr.GetLowerBound(0) + r - a(0), arr.GetLowerBound(1) + c - a(1)))
-                            End If
-                        Next
-                    Next
-                Next
-                Sheet.Book.App.Changed(Me)
+                Write(value, False)
             End Set
         End Property
+
+        Private Sub Write(value As Object, raw As Boolean)
+            Dim arr = TryCast(value, Array)
+            For Each p In Coords()
+                If Sheet.ProtectContents AndAlso Sheet.X.Cell(p(0), p(1)).Style.Protection.Locked Then Fail("The cell or chart you're trying to change is on a protected sheet.")
+            Next
+            For Each a In Areas
+                For r = a(0) To a(2)
+                    For c = a(1) To a(3)
+                        If arr Is Nothing Then
+                            Typed(Sheet.X.Cell(r, c), value, raw)
+                        ElseIf arr.Rank = 1 Then
+                            If c - a(1) < arr.Length Then Typed(Sheet.X.Cell(r, c), arr.GetValue(arr.GetLowerBound(0) + c - a(1)), raw)
+                        ElseIf r - a(0) < arr.GetLength(0) AndAlso c - a(1) < arr.GetLength(1) Then
+                            Typed(Sheet.X.Cell(r, c), arr.GetValue(arr.GetLowerBound(0) + r - a(0), arr.GetLowerBound(1) + c - a(1)), raw)
+                        End If
+                    Next
+                Next
+            Next
+            Sheet.Book.App.Changed(Me)
+        End Sub
 
         Public Property Formula As Object
             Get
@@ -867,13 +874,13 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
 
         ' As typing in Excel: "=..." is a formula, text stays text in an "@" cell, else numeric text becomes a Double.
-        Private Shared Sub Typed(c As IXLCell, v As Object)
+        Private Shared Sub Typed(c As IXLCell, v As Object, raw As Boolean)
+            If TypeOf v Is Range Then v = v.Value
             If v Is Nothing OrElse IsDBNull(v) OrElse (TypeOf v Is String AndAlso CStr(v) = "") Then
                 c.Clear(XLClearOptions.Contents)
                 Return
             End If
-            Dim text = c.Style.NumberFormat.Format = "@"
-            If TypeOf v Is Range Then v = v.Value
+            Dim text = raw OrElse c.Style.NumberFormat.Format = "@"
             If TypeOf v Is String Then
                 Dim s = CStr(v), d As Double
                 If text Then
@@ -881,7 +888,7 @@ Namespace Microsoft.Office.Interop.Excel
                     c.DataType = XLDataType.Text
                 ElseIf s.StartsWith("=") AndAlso s.Length > 1 Then
                     c.FormulaA1 = s.Substring(1)
-                ElseIf Double.TryParse(s.Trim(), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, d) Then
+                ElseIf Double.TryParse(s.Trim(), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, d) AndAlso Not Double.IsNaN(d) AndAlso Not Double.IsInfinity(d) Then
                     c.SetValue(d)
                 Else
                     c.SetValue(s)
@@ -898,13 +905,9 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Text As String
             Get
-                Dim c = First()
-                If c.IsEmpty(XLCellsUsedOptions.Contents) Then Return ""
-                Try
-                    Return c.GetFormattedString()
-                Catch
-                    Return CStr(CellValue(c))
-                End Try
+                Dim v = CellValue(First())
+                If v Is Nothing Then Return ""
+                Return New ExcelNumberFormat.NumberFormat(CStr(NumberFormat)).Format(v, Globalization.CultureInfo.InvariantCulture)
             End Get
         End Property
 
@@ -1054,27 +1057,29 @@ Namespace Microsoft.Office.Interop.Excel
                 For r = a(0) To a(2)
                     Sheet.X.Row(r).Style = above.Style
                     Sheet.X.Row(r).Height = above.Height
-                    For Each c In above.CellsUsed(XLCellsUsedOptions.All)
+                    For Each c In above.CellsUsed(XLCellsUsedOptions.All).Where(Function(x) x.Address.ColumnNumber >= a(1) And x.Address.ColumnNumber <= a(3))
                         Sheet.X.Cell(r, c.Address.ColumnNumber).Style = c.Style
                     Next
                 Next
             End If
         End Sub
 
-        ' Writes a recordset from this cell on, late-bound (Fields.Count, Fields(i).Value, EOF, MoveNext).
+        ' Writes a recordset from this cell on, values as they come (late-bound: Fields.Count, Fields(i).Value, EOF, MoveNext).
         Public Function CopyFromRecordset(Data As Object, Optional MaxRows As Object = Nothing, Optional MaxColumns As Object = Nothing) As Integer
-            Dim n = 0, fc As Integer = Data.Fields.Count
-            Dim r = A0(0), c = A0(1)
-            While Not CBool(Data.EOF) AndAlso (MaxRows Is Nothing OrElse n < CInt(MaxRows))
-                Dim row(fc - 1) As Object
-                For i = 0 To fc - 1
-                    row(i) = Data.Fields(i).Value
-                Next
-                CType(Sheet.Rect(r + n, c, r + n, c + fc - 1), Range).Value = row
+            Dim rows As New List(Of Object()), fc As Integer = Data.Fields.Count
+            While Not CBool(Data.EOF) AndAlso (MaxRows Is Nothing OrElse rows.Count < CInt(MaxRows))
+                rows.Add(Enumerable.Range(0, fc).Select(Function(i) Data.Fields(i).Value).ToArray())
                 Data.MoveNext()
-                n += 1
             End While
-            Return n
+            If rows.Count = 0 Then Return 0
+            Dim arr(rows.Count - 1, fc - 1) As Object
+            For r = 0 To rows.Count - 1
+                For c = 0 To fc - 1
+                    arr(r, c) = rows(r)(c)
+                Next
+            Next
+            Sheet.Rect(A0(0), A0(1), A0(0) + rows.Count - 1, A0(1) + fc - 1).Write(arr, True)
+            Return rows.Count
         End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
