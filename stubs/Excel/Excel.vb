@@ -75,7 +75,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property DisplayWorkbookTabs As Boolean = True
         Public Property StatusBar As Object = False
         Public ReadOnly Property Version As String = "16.0"
-        Public Property ThisWorkbook As Workbook
+        Public ReadOnly Property ThisWorkbook As Workbook
 
         Public Sub New()
             Workbooks = New Workbooks(Me)
@@ -90,7 +90,7 @@ Namespace Microsoft.Office.Interop.Excel
         ' Loads folder/workbook.txt as the running workbook and makes this the instance GetObject reaches.
         Public Shared Function Start(folder As String) As Application
             Dim app As New Application
-            app.ThisWorkbook = Workbook.Load(app, folder)
+            app._ThisWorkbook = Workbook.Load(app, folder)
             app.Workbooks.List.Add(app.ThisWorkbook)
             _running = app
             Return app
@@ -100,7 +100,7 @@ Namespace Microsoft.Office.Interop.Excel
             If EnableEvents AndAlso target.Sheet.Book Is ThisWorkbook Then RaiseEvent SheetChange(target.Sheet, target)
         End Sub
 
-        Public ReadOnly Property ActiveWorkbook As Workbook
+        Friend ReadOnly Property ActiveWorkbook As Workbook
             Get
                 Return Workbooks.List.LastOrDefault()
             End Get
@@ -151,11 +151,6 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Sub New(app As Application)
             Me.App = app
         End Sub
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
         Public Function Add() As Workbook
             Dim x As New XLWorkbook
             x.AddWorksheet("Sheet1")
@@ -186,12 +181,6 @@ Namespace Microsoft.Office.Interop.Excel
             Next
             If Sheets.List.Count > 0 Then ActiveSheet = Sheets.List(0)
         End Sub
-
-        Public ReadOnly Property Worksheets As Sheets
-            Get
-                Return Sheets
-            End Get
-        End Property
 
         Public Sub SaveAs(Filename As String)
             X.SaveAs(Filename)
@@ -241,7 +230,6 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Sheets
-        Implements IEnumerable
         Friend ReadOnly List As New List(Of Worksheet)
         Default Public ReadOnly Property Item(Index As Object) As Object
             Get
@@ -258,9 +246,6 @@ Namespace Microsoft.Office.Interop.Excel
                 Return List.Count
             End Get
         End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
-        End Function
     End Class
 
     Public Class Worksheet
@@ -380,7 +365,6 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Shapes
-        Implements IEnumerable
         Friend ReadOnly List As New List(Of Shape)
         Default Public ReadOnly Property Item(Index As Object) As Shape
             Get
@@ -397,9 +381,6 @@ Namespace Microsoft.Office.Interop.Excel
                 Return List.Count
             End Get
         End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
-        End Function
     End Class
 
     Public Class Shape
@@ -430,7 +411,6 @@ Namespace Microsoft.Office.Interop.Excel
         Private ReadOnly Kind As Integer
         Public ReadOnly Property Filters As New FileDialogFilters
         Public ReadOnly Property SelectedItems As New FileDialogSelectedItems
-        Public Property Title As String = ""
         Friend Sub New(kind As Integer)
             Me.Kind = kind
         End Sub
@@ -443,7 +423,7 @@ Namespace Microsoft.Office.Interop.Excel
                     SelectedItems.List.Add(d.SelectedPath)
                 End Using
             Else
-                Using d As New Windows.Forms.OpenFileDialog With {.Title = Title}
+                Using d As New Windows.Forms.OpenFileDialog
                     d.Filter = String.Join("|", Filters.List.Select(Function(f) f.Key & "|" & f.Value))
                     If d.ShowDialog() <> Windows.Forms.DialogResult.OK Then Return 0
                     SelectedItems.List.Add(d.FileName)
@@ -470,11 +450,6 @@ Namespace Microsoft.Office.Interop.Excel
                 Return List(Index - 1)
             End Get
         End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
     End Class
 
     Public Class Validation
@@ -492,7 +467,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
     End Class
 
-    ' Conditional formats are kept (rule and colours) but not painted: nothing reads them back from the cells.
+    ' Conditional formats are kept as rules on the sheet, not painted: nothing reads them back from the cells.
     Public Class FormatConditions
         Private ReadOnly R As Range
         Friend Sub New(r As Range)
@@ -538,40 +513,24 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Class Interior
         Private ReadOnly R As Range
-        Private _color As Object, _index As Object
         Public Property TintAndShade As Object = 0
         Public Property PatternColorIndex As Object = 1
         Friend Sub New(r As Range)
             Me.R = r
         End Sub
-        Public Property Color As Object
-            Get
-                If R Is Nothing Then Return _color
-                Dim c = R.First.Style.Fill.BackgroundColor
-                Return If(c.ColorType = XLColorType.Color, ToRgb(c.Color), &HFFFFFF)
-            End Get
+        Public WriteOnly Property Color As Object
             Set(value As Object)
-                _color = value
                 If R IsNot Nothing Then R.Styles(Sub(s) s.Fill.BackgroundColor = XLColor.FromColor(FromRgb(CInt(value))))
             End Set
         End Property
-        Public Property ColorIndex As Object
-            Get
-                If R Is Nothing Then Return _index
-                Dim c = R.First.Style.Fill.BackgroundColor
-                Return If(c.ColorType = XLColorType.Indexed AndAlso c.Indexed > 7 AndAlso c.Indexed < 64, c.Indexed - 7, -4142)
-            End Get
+        Public WriteOnly Property ColorIndex As Object
             Set(value As Object)
-                _index = value
                 If R IsNot Nothing Then R.Styles(Sub(s) s.Fill.BackgroundColor = Palette(CInt(value)))
             End Set
         End Property
         Friend Shared Function Palette(i As Integer) As XLColor
             If i <= 0 Then Return XLColor.NoColor
             Return XLColor.FromIndex(i + 7)
-        End Function
-        Friend Shared Function ToRgb(c As Drawing.Color) As Integer
-            Return c.R + c.G * 256 + c.B * 65536
         End Function
         Friend Shared Function FromRgb(v As Integer) As Drawing.Color
             Return Drawing.Color.FromArgb(v And 255, (v >> 8) And 255, (v >> 16) And 255)
@@ -602,18 +561,12 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Sub New(r As Range)
             Me.R = r
         End Sub
-        Public Property Size As Object
-            Get
-                Return R.First.Style.Font.FontSize
-            End Get
+        Public WriteOnly Property Size As Object
             Set(value As Object)
                 R.Styles(Sub(s) s.Font.FontSize = CDbl(value))
             End Set
         End Property
-        Public Property Bold As Object
-            Get
-                Return R.First.Style.Font.Bold
-            End Get
+        Public WriteOnly Property Bold As Object
             Set(value As Object)
                 R.Styles(Sub(s) s.Font.Bold = CBool(value))
             End Set
@@ -621,7 +574,7 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Range
-        Implements IConvertible, IEnumerable
+        Implements IConvertible
         Friend ReadOnly Sheet As Worksheet
         Friend ReadOnly Areas As List(Of Integer())
         Private ReadOnly Kind As Integer ' 0 cells, 1 rows, 2 columns: what Count counts
@@ -696,16 +649,6 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        Public Property Range(Cell1 As Object, Optional Cell2 As Object = Nothing) As Object
-            Get
-                Dim r As Range = Sheet.Range(Cell1, Cell2)
-                Return New Range(Sheet, r.Areas.Select(Function(a) New Integer() {a(0) + A0(0) - 1, a(1) + A0(1) - 1, a(2) + A0(0) - 1, a(3) + A0(1) - 1}))
-            End Get
-            Set(value As Object)
-                CType(Range(Cell1, Cell2), Range).Value = value
-            End Set
-        End Property
-
         Public ReadOnly Property Rows(Optional RowIndex As Object = Nothing) As Range
             Get
                 If RowIndex Is Nothing Then Return New Range(Sheet, {A0}, 1)
@@ -758,18 +701,6 @@ Namespace Microsoft.Office.Interop.Excel
             Set(value As Object)
                 CType(Resize(RowSize, ColumnSize), Range).Value = value
             End Set
-        End Property
-
-        Public ReadOnly Property Worksheet As Worksheet
-            Get
-                Return Sheet
-            End Get
-        End Property
-
-        Public ReadOnly Property Parent As Worksheet
-            Get
-                Return Sheet
-            End Get
         End Property
 
         Public ReadOnly Property Address(Optional RowAbsolute As Object = True, Optional ColumnAbsolute As Object = True) As String
@@ -850,16 +781,6 @@ Namespace Microsoft.Office.Interop.Excel
             Sheet.Book.App.Changed(Me)
         End Sub
 
-        Public Property Formula As Object
-            Get
-                Dim c = First()
-                Return If(c.HasFormula, "=" & c.FormulaA1, CellValue(c))
-            End Get
-            Set(value As Object)
-                Me.Value = value
-            End Set
-        End Property
-
         Private Shared Function CellValue(c As IXLCell) As Object
             If c.IsEmpty(XLCellsUsedOptions.Contents) Then Return Nothing
             Dim v As Object
@@ -935,20 +856,14 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        Public Property NumberFormatLocal As Object
-            Get
-                Return NumberFormat
-            End Get
+        Public WriteOnly Property NumberFormatLocal As Object
             Set(value As Object)
                 NumberFormat = value
             End Set
         End Property
 
         ' 1 general, 2 left, 3 centre, 4 right (old and xlHAlign values)
-        Public Property HorizontalAlignment As Object
-            Get
-                Return First().Style.Alignment.Horizontal
-            End Get
+        Public WriteOnly Property HorizontalAlignment As Object
             Set(value As Object)
                 Dim h = XLAlignmentHorizontalValues.General
                 Select Case CInt(value)
@@ -960,10 +875,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        Public Property RowHeight As Object
-            Get
-                Return Sheet.X.Row(A0(0)).Height
-            End Get
+        Public WriteOnly Property RowHeight As Object
             Set(value As Object)
                 Sheet.Guard("AllowFormattingRows")
                 For Each a In Areas
@@ -1025,10 +937,6 @@ Namespace Microsoft.Office.Interop.Excel
             Sheet.Sel = Me
         End Sub
 
-        Public Sub Activate()
-            Sheet.Sel = Me
-        End Sub
-
         ' Shifts cells up (whole rows are deleted as rows); areas go bottom first so the others keep their place.
         Public Sub Delete(Optional Shift As Object = Nothing)
             Dim whole = Areas.All(Function(a) a(1) = 1 And a(3) = MaxCol)
@@ -1080,10 +988,6 @@ Namespace Microsoft.Office.Interop.Excel
             Next
             Sheet.Rect(A0(0), A0(1), A0(0) + rows.Count - 1, A0(1) + fc - 1).Write(arr, True)
             Return rows.Count
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Coords().Select(Function(p) Sheet.Rect(p(0), p(1), p(0), p(1))).GetEnumerator()
         End Function
 
         Private Shared Function V(o As Object) As Object
