@@ -188,6 +188,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public Sub Close(Optional SaveChanges As Object = Nothing)
             App.Workbooks.List.Remove(Me)
+            X.Dispose()
         End Sub
 
         ' The layout file of the brief: sheet/format/unlock/value/width/shape/protect directives, TAB-separated.
@@ -233,12 +234,9 @@ Namespace Microsoft.Office.Interop.Excel
         Friend ReadOnly List As New List(Of Worksheet)
         Default Public ReadOnly Property Item(Index As Object) As Object
             Get
-                If TypeOf Index Is String Then
-                    Dim s = List.FirstOrDefault(Function(w) String.Equals(w.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
-                    If s Is Nothing Then Throw New IndexOutOfRangeException()
-                    Return s
-                End If
-                Return List(CInt(Index) - 1)
+                Dim s = If(TypeOf Index Is String, List.FirstOrDefault(Function(w) String.Equals(w.Name, CStr(Index), StringComparison.OrdinalIgnoreCase)), List.ElementAtOrDefault(CInt(Index) - 1))
+                If s Is Nothing Then Throw New IndexOutOfRangeException()
+                Return s
             End Get
         End Property
         Public ReadOnly Property Count As Integer
@@ -348,7 +346,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         Public Sub Unprotect(Optional Password As Object = Nothing)
-            If Prot IsNot Nothing AndAlso CStr(Prot("Password")) <> CStr(If(Password, "")) Then Fail("The password you supplied is not correct.")
+            If Prot IsNot Nothing AndAlso CStr(Prot("Password")) <> "" AndAlso CStr(Prot("Password")) <> CStr(If(Password, "")) Then Fail("The password you supplied is not correct.")
             Prot = Nothing
         End Sub
 
@@ -789,8 +787,6 @@ Namespace Microsoft.Office.Interop.Excel
             Catch
                 Return "#VALUE!"
             End Try
-            If TypeOf v Is String AndAlso c.DataType = XLDataType.Number Then Return CDbl(v)
-            If TypeOf v Is String AndAlso CStr(v) = "" AndAlso Not c.HasFormula Then Return Nothing
             Return v
         End Function
 
@@ -801,7 +797,7 @@ Namespace Microsoft.Office.Interop.Excel
                 c.Clear(XLClearOptions.Contents)
                 Return
             End If
-            Dim text = raw OrElse c.Style.NumberFormat.Format = "@"
+            Dim text = raw OrElse c.Style.NumberFormat.Format = "@" OrElse c.Style.NumberFormat.NumberFormatId = 49
             If TypeOf v Is String Then
                 Dim s = CStr(v), d As Double
                 If text Then
