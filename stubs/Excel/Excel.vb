@@ -100,7 +100,7 @@ Namespace Microsoft.Office.Interop.Excel
             If EnableEvents AndAlso target.Sheet.Book Is ThisWorkbook Then RaiseEvent SheetChange(target.Sheet, target)
         End Sub
 
-        Friend ReadOnly Property ActiveWorkbook As Workbook
+        Public ReadOnly Property ActiveWorkbook As Workbook
             Get
                 Return Workbooks.List.LastOrDefault()
             End Get
