@@ -62,12 +62,11 @@ Public Class C_sh21
                                     MsgBox("结束日期输入格式有误！", 48)
                                     Exit Sub
                                 Else
-                                    rq2 = " and  单据日期>" & QRf("日期") & Format(CDate(.Value), "yyyy-MM-dd") & QRf("日期")
-                                    rq3 = " and  单据日期<=" & QRf("日期") & Format(CDate(.Value), "yyyy-MM-dd") & QRf("日期")
+                                    rq3 = rq3 & " and  单据日期<=" & QRf("日期") & Format(CDate(.Value), "yyyy-MM-dd") & QRf("日期")
                                     ' rq4 limits the closing balance; when B7 is empty it stays
                                     ' empty and the closing balance covers every approved
                                     ' document.
-                                    rq4 = " and  单据日期<" & QRf("日期") & Format(CDate(.Value), "yyyy-MM-dd") & QRf("日期")
+                                    rq4 = " and  单据日期<=" & QRf("日期") & Format(CDate(.Value), "yyyy-MM-dd") & QRf("日期")
                                 End If
                             End If
                         End With
@@ -135,7 +134,7 @@ Public Class C_sh21
                                 S1 = S1 & " GROUP BY 货物编号,出库仓库 "
                                 ' S1 is embedded twice, once per item and once for the grand
                                 ' total, so any change to S1 affects both.
-                                S2 = " SELECT   null as ' ', 仓库名称, 货物编号,货物名称,规格型号,单位,货物分类,期初结存, 期初金额 "
+                                S2 = " SELECT   null as ' ', 仓库名称, 货物编号,货物名称,规格型号,单位,货物分类,期初结存, 期初金额 as 期初结存金额 "
                                 S2 = S2 & " , 本期入库数量, 本期入库金额 "
                                 S2 = S2 & " ,  本期出库数量, 本期出库金额 "
                                 S2 = S2 & " ,期末结存数量,期末结存金额 "
@@ -188,7 +187,7 @@ Public Class C_sh21
                                 S1 = S1 & " SELECT       '3' as 序号, '所有仓库' as 仓库名称,货物编号,0 as 期初结存数量, 0  as 期初结存金额,0 as 本期入库数量,0 as 本期入库金额,0 as 本期出库数量,0 as 本期出库金额 ,sum(-数量) as 期末结存数量, sum(-金额) as 期末结存金额"
                                 S1 = S1 & " FROM  出库明细  where  单据状态='已审核'  " & FS & rq4
                                 S1 = S1 & " GROUP BY 货物编号 "
-                                S2 = " SELECT   null as ' ', 仓库名称, 货物编号,货物名称,规格型号,单位,货物分类,期初结存, 期初金额 "
+                                S2 = " SELECT   null as ' ', 仓库名称, 货物编号,货物名称,规格型号,单位,货物分类,期初结存, 期初金额 as 期初结存金额 "
                                 S2 = S2 & " , 本期入库数量, 本期入库金额 "
                                 S2 = S2 & " ,  本期出库数量, 本期出库金额 "
                                 S2 = S2 & " ,期末结存数量,期末结存金额 "
@@ -230,11 +229,11 @@ Public Class C_sh21
                             .RowHeight = 20
                             .Borders.ColorIndex = 15
                         End With
-                        .Range("A3") = "共查询到" & count & "条记录。"
+                        .Range("A3") = "共查询到" & count - 1 & "条记录。"
                         ' The header block starts at column D and its array is 1-based, so index +
                         ' 3 gives the sheet column; e.g. index 5 maps to column 8, H.
                         .Columns(CNtoW(Zbt("期初结存", BT) + 3) & ":" & CNtoW(Zbt("期初结存", BT) + 3)).NumberFormatLocal = "0.000"
-                        .Columns(CNtoW(Zbt("期初金额", BT) + 3) & ":" & CNtoW(Zbt("期初金额", BT) + 3)).NumberFormatLocal = "0.00"
+                        .Columns(CNtoW(Zbt("期初结存金额", BT) + 3) & ":" & CNtoW(Zbt("期初结存金额", BT) + 3)).NumberFormatLocal = "0.00"
                         s()
                         .Range("F6").Select()
                     End With

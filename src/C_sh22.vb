@@ -35,35 +35,34 @@ Public Class C_sh22
         With vbt.ActiveSheet
             ' End(3) jumps up from row 65300 to the last filled cell in column D. The range adds 5
             ' spare rows, so a last row of 40 gives D5:R45.
-            Arn = .Range("D5:R" & .Range("D65300").End(3).Row + 5) '设置单据区域
+            Arn = .Range("D5:R" & .Range("D65300").End(3).Row + 5).Value '设置单据区域
             Zhb = ZDY_mk.HBt(Arn)
         End With
         Select Case A '根据传入的参数判断当前是那个事务在调用
             Case "<%刷新%>" '==================================================================================刷新开始
                 With vbt.ActiveSheet
                     '获取时间范围
-                    With .B6
+                    With .Range("B6")
                         If Len(LTrim(RTrim(.Text))) <> 0 Then
                             ' An invalid date stops the refresh before the sheet is cleared, so
                             ' the existing report stays as it was.
                             If Not IsDate(.Text) Then MsgBox("起始日期输入格式有误！", 48) : Exit Sub
-                            sql1 = " and  单据日期<" & SQL_mk.QRf("日期") & Format(.Text, "yyyy-MM-dd") & SQL_mk.QRf("日期")
-                            sql2 = " and  单据日期>=" & SQL_mk.QRf("日期") & Format(.Text, "yyyy-MM-dd") & SQL_mk.QRf("日期")
+                            sql1 = " and  单据日期<" & SQL_mk.QRf("日期") & Format(CDate(.Text), "yyyy-MM-dd") & SQL_mk.QRf("日期")
+                            sql2 = " and  单据日期>=" & SQL_mk.QRf("日期") & Format(CDate(.Text), "yyyy-MM-dd") & SQL_mk.QRf("日期")
                         End If
                     End With
-                    With .B7
+                    With .Range("B7")
                         If Len(LTrim(RTrim(.Text))) <> 0 Then
                             If Not IsDate(.Text) Then MsgBox("结束日期输入格式有误！", 48) : Exit Sub
-                            sql1 = " and  单据日期>" & SQL_mk.QRf("日期") & Format(.Text, "yyyy-MM-dd") & SQL_mk.QRf("日期")
-                            sql2 = " and  单据日期<=" & SQL_mk.QRf("日期") & Format(.Text, "yyyy-MM-dd") & SQL_mk.QRf("日期")
+                            sql2 = sql2 & " and  单据日期<=" & SQL_mk.QRf("日期") & Format(CDate(.Text), "yyyy-MM-dd") & SQL_mk.QRf("日期")
                             ' Holds the condition for the closing-balance blocks.
-                            sql3 = " and  单据日期<" & SQL_mk.QRf("日期") & Format(.Text, "yyyy-MM-dd") & SQL_mk.QRf("日期")
+                            sql3 = " and  单据日期<=" & SQL_mk.QRf("日期") & Format(CDate(.Text), "yyyy-MM-dd") & SQL_mk.QRf("日期")
                         End If
                     End With
 
 
                     '获取货物条件
-                    With .B7
+                    With .Range("B9")
                         If .Text <> "" Then
                             ' Doubling single quotes keeps the typed text inside the SQL string
                             ' literal. The %...% pattern matches the text anywhere in the field.
@@ -71,37 +70,37 @@ Public Class C_sh22
                         End If
                     End With
 
-                    With .B8
+                    With .Range("B10")
                         If .Text <> "" Then
                             sql0 = sql0 & "  and   货物名称  like '%" & Replace(.Text, "'", "''") & "%' "
                         End If
                     End With
 
-                    With .B9
+                    With .Range("B11")
                         If .Text <> "" Then
                             sql0 = sql0 & "  and   规格型号  like '%" & Replace(.Text, "'", "''") & "%' "
                         End If
                     End With
 
-                    With .B10
+                    With .Range("B12")
                         If .Text <> "" Then
                             sql0 = sql0 & "  and   单位  like '%" & Replace(.Text, "'", "''") & "%' "
                         End If
                     End With
 
-                    With .B11
+                    With .Range("B13")
                         If .Text <> "" Then
                             sql0 = sql0 & "  and   货物分类  like '%" & Replace(.Text, "'", "''") & "%' "
                         End If
                     End With
 
                     '获取其他条件,判断是否有明细
-                    With .B7
-                        ' A value in B7 selects the per-warehouse layout. An empty B7 reports all
+                    With .Range("B8")
+                        ' A value in B8 selects the per-warehouse layout. An empty B8 reports all
                         ' warehouses together under one name.
                         If .Text <> "" Then
                             '-----------------------------------------以下是期初结存-----------------------------------------------------------
-                            sql = sql & " SELECT        '2' as 序号, 入库仓库 as 仓库名称 ,货物编号,sum(数量) as 本期, sum(金额) /sum(数量) as 单价,sum(金额) as 库存金额"
+                            sql = sql & " SELECT        '2' as 序号, 入库仓库 as 仓库名称 ,货物编号,sum(数量) as 当前库存, sum(金额) /sum(数量) as 单价,sum(金额) as 库存金额"
                             ' Only movements on approved documents are counted.
                             sql = sql & " FROM  入库明细  where  单据状态='已审核' " & sql0 & " and  入库仓库  like '%" & Replace(.Text, "'", "''") & "%' "
                             sql = sql & " GROUP BY 入库仓库,货物编号 "
@@ -109,7 +108,7 @@ Public Class C_sh22
 
                             ' Outbound quantities are negated so that summing inbound and outbound
                             ' rows per item gives the net stock on hand.
-                            sql = sql & " SELECT       '3' as 序号, 出库仓库,货物编号,sum(-数量) as 库存, sum(金额) /sum(数量) as 单价, sum(金额) as 库存金额"
+                            sql = sql & " SELECT       '3' as 序号, 出库仓库,货物编号,sum(-数量) as 库存, sum(金额) /sum(数量) as 单价, sum(-金额) as 库存金额"
                             sql = sql & " FROM  出库明细  where  单据状态='已审核'  " & sql0 & " and  出库仓库  like '%" & Replace(.Text, "'", "''") & "%' "
                             sql = sql & " GROUP BY 出库仓库,货物编号 "
                             '------------------------------------------以上是期初结存----------------------------------------
@@ -123,7 +122,7 @@ Public Class C_sh22
                             ' columns before the '合计：' label so the totals line up under the item
                             ' columns.
                             result = result & "   Union ALL "
-                            result = result & " SELECT   null,null,null,null,null,null,null,null,'合计：',sum(当前库存) as 当前库存,sum(库存金额) as 库存金额,null FROM( " & sql
+                            result = result & " SELECT   null,null,null,null,null,null,null,null,'合计：',sum(当前库存) as 当前库存,sum(库存金额) as 库存金额 FROM( " & sql
                             result = result & " ) A    "
                         Else
                             ' The opening-balance blocks are added only when a start-date
@@ -131,7 +130,7 @@ Public Class C_sh22
                             ' in-period blocks below.
                             If sql1 <> "" Then
                                 '-----------------------------------------以下是期初结存-----------------------------------------------------------
-                                sql = sql & " SELECT        '2' as 序号, '所有仓库' as 仓库名称,货物编号,sum(数量) as 期初结存数量, sum(金额) /sum(数量) as 期初单价, sum(金额) as 期初结存金额,0 as 本期入库数量,0 as 本期入库金额,0 as 本期出库数量,0 as 本期出库金额,0 as 期末结存数量,0 as 期末结存金额" '入库数量
+                                sql = sql & " SELECT        '2' as 序号, '所有仓库' as 仓库名称,货物编号,sum(数量) as 期初结存数量, sum(金额) as 期初结存金额,0 as 本期入库数量,0 as 本期入库金额,0 as 本期出库数量,0 as 本期出库金额,0 as 期末结存数量,0 as 期末结存金额" '入库数量
 
                                 sql = sql & " FROM  入库明细  where  单据状态='已审核' " & sql0 & sql1
 
@@ -141,7 +140,7 @@ Public Class C_sh22
                                 ' the same order. The outer names come from the first SELECT.
                                 sql = sql & "  Union ALL"
 
-                                sql = sql & " SELECT       '3' as 序号, '所有仓库' as 仓库名称,货物编号,sum(-数量) as 期初结存数量, sum(金额) /sum(数量) as 期初单价, sum(-金额) as 期初结存金额,0 as 本期入库数量,0 as 本期入库金额,0 as 本期出库数量,0 as 本期出库金额,0 as 期末结存数量,0 as 期末结存金额" ''出库数量
+                                sql = sql & " SELECT       '3' as 序号, '所有仓库' as 仓库名称,货物编号,sum(-数量) as 期初结存数量, sum(-金额) as 期初结存金额,0 as 本期入库数量,0 as 本期入库金额,0 as 本期出库数量,0 as 本期出库金额,0 as 期末结存数量,0 as 期末结存金额" ''出库数量
                                 sql = sql & " FROM  出库明细  where  单据状态='已审核'  " & sql0 & sql1
 
                                 sql = sql & " GROUP BY 货物编号 "
@@ -150,30 +149,30 @@ Public Class C_sh22
                                 sql = sql & "  Union ALL"
                             End If
                             '入库加上区间
-                            sql = sql & " SELECT        '2' as 序号, '所有仓库' as 仓库名称,货物编号,0 as 期初结存数量,0 as 期初结存金额 ,sum(数量) as 本期入库数量, sum(金额) /sum(数量) as 本期单价, sum(金额) as 本期入库金额,0 as 本期出库数量,0 as 本期出库金额,0 as 期末结存数量,0 as 期末结存金额" '入库数量
+                            sql = sql & " SELECT        '2' as 序号, '所有仓库' as 仓库名称,货物编号,0 as 期初结存数量,0 as 期初结存金额 ,sum(数量) as 本期入库数量, sum(金额) as 本期入库金额,0 as 本期出库数量,0 as 本期出库金额,0 as 期末结存数量,0 as 期末结存金额" '入库数量
                             sql = sql & " FROM  入库明细  where  单据状态='已审核' " & sql0 & sql2
 
                             sql = sql & " GROUP BY 货物编号 "
                             sql = sql & "  Union ALL"
                             '出库加上区间
-                            sql = sql & " SELECT       '3' as 序号, '所有仓库' as 仓库名称,货物编号,0 as 期初结存数量 ,0 as 期初结存金额,0 as 本期入库数量,0 as 本期入库金额,sum(数量) as 本期出库数量, sum(金额) /sum(数量) as 本期单价, sum(金额) as 本期出库金额,0 as 期末结存数量,0 as 期末结存金额" ''出库数量
+                            sql = sql & " SELECT       '3' as 序号, '所有仓库' as 仓库名称,货物编号,0 as 期初结存数量 ,0 as 期初结存金额,0 as 本期入库数量,0 as 本期入库金额,sum(数量) as 本期出库数量, sum(金额) as 本期出库金额,0 as 期末结存数量,0 as 期末结存金额" ''出库数量
                             sql = sql & " FROM  出库明细  where  单据状态='已审核'  " & sql0 & sql2
 
                             sql = sql & " GROUP BY 货物编号 "
                             sql = sql & "  Union ALL"
 
-                            sql = sql & " SELECT        '2' as 序号, '所有仓库' as 仓库名称,货物编号,0 as 期初结存数量, 0 as 期初结存金额,0 as 本期入库数量,0 as 本期入库金额,0 as 本期出库数量,0 as 本期出库金额 ,sum(数量) as 期末结存数量, sum(金额) /sum(数量) as 期末单价, sum(金额) as 期末结存金额" '入库数量
+                            sql = sql & " SELECT        '2' as 序号, '所有仓库' as 仓库名称,货物编号,0 as 期初结存数量, 0 as 期初结存金额,0 as 本期入库数量,0 as 本期入库金额,0 as 本期出库数量,0 as 本期出库金额 ,sum(数量) as 期末结存数量, sum(金额) as 期末结存金额" '入库数量
                             sql = sql & " FROM  入库明细  where  单据状态='已审核' " & sql0 & sql3
 
                             sql = sql & " GROUP BY 货物编号 "
                             sql = sql & "  Union ALL"
 
-                            sql = sql & " SELECT       '3' as 序号, '所有仓库' as 仓库名称,货物编号,0 as 期初结存数量, 0  as 期初结存金额,0 as 本期入库数量,0 as 本期入库金额,0 as 本期出库数量,0 as 本期出库金额 ,sum(-数量) as 期末结存数量, sum(金额) /sum(数量) as 期末单价, sum(-金额) as 期末结存金额" ''出库数量
+                            sql = sql & " SELECT       '3' as 序号, '所有仓库' as 仓库名称,货物编号,0 as 期初结存数量, 0  as 期初结存金额,0 as 本期入库数量,0 as 本期入库金额,0 as 本期出库数量,0 as 本期出库金额 ,sum(-数量) as 期末结存数量, sum(-金额) as 期末结存金额" ''出库数量
                             sql = sql & " FROM  出库明细  where  单据状态='已审核'  " & sql0 & sql3
 
                             sql = sql & " GROUP BY 货物编号 "
-                            result = " SELECT   null as ' ','所有仓库' as 仓库名称,A.货物编号,货物信息.货物名称,货物信息.规格型号,货物信息.单位,货物信息.货物分类,期初结存数量, 期初结存金额  "
-                            result = result & " ,本期入库数量,本期入库金额"
+                            result = " SELECT   null as ' ','所有仓库' as 仓库名称,A.货物编号,货物信息.货物名称,货物信息.规格型号,货物信息.单位,货物信息.货物分类,sum(期初结存数量) as 期初结存数量,sum(期初结存金额) as 期初结存金额  "
+                            result = result & " ,sum(本期入库数量) as 本期入库数量,sum(本期入库金额) as 本期入库金额"
                             result = result & " ,sum(本期出库数量) as 本期出库数量,sum(本期出库金额) as 本期出库金额 "
                             result = result & " ,sum(期末结存数量) as 期末结存数量,sum(期末结存金额) as 期末结存金额 "
                             result = result & "  FROM( " & sql
@@ -209,19 +208,23 @@ Public Class C_sh22
                         .RowHeight = 20
                         .Borders.ColorIndex = 15
                     End With
-                    .Range("A3") = "共查询到" & SQL_mk.count & "条记录。"
+                    .Range("A3") = "共查询到" & SQL_mk.count - 1 & "条记录。"
                     ' The header position is shifted by 3 because the report area starts at column
                     ' D. CNtoW turns the resulting column number into column letters for the
                     ' range.
-                    .Columns(SQL_mk.CNtoW(ZDY_mk.Zbt("期初结存", Zhb) + 3) & ":" & SQL_mk.CNtoW(ZDY_mk.Zbt("期初结存", Zhb) + 3)).NumberFormatLocal = "0.000"
-                    .Columns(SQL_mk.CNtoW(ZDY_mk.Zbt("期初金额", Zhb) + 3) & ":" & SQL_mk.CNtoW(ZDY_mk.Zbt("期初金额", Zhb) + 3)).NumberFormatLocal = "0.00"
+                    If .Range("B8").Text = "" Then
+                        Zhb = ZDY_mk.HBt(.Range("D5:R5").Value)
+                        .Columns(SQL_mk.CNtoW(ZDY_mk.Zbt("期初结存", Zhb) + 3) & ":" & SQL_mk.CNtoW(ZDY_mk.Zbt("期初结存", Zhb) + 3)).NumberFormatLocal = "0.000"
+                        .Columns(SQL_mk.CNtoW(ZDY_mk.Zbt("期初结存金额", Zhb) + 3) & ":" & SQL_mk.CNtoW(ZDY_mk.Zbt("期初结存金额", Zhb) + 3)).NumberFormatLocal = "0.00"
+                    End If
                     SQL_mk.s()
                     '-------------------------------------------------------------------------------
                     '选择第一个单元格
                     .Range("F6").Select()
                 End With
-            ' The query action does nothing here.
             Case "<%查询%>" '==================================================================================查询开始
+                CZ("<%刷新%>")
+                MsgBox("查询完成！", 64)
             Case "<%导出%>" '==============================================================================导出开始
                 '检查权限,按照出库单的权限判断,因为没找到自定义报表所属的功能模块名称
                 With vbt.ActiveSheet
