@@ -95,11 +95,19 @@ Namespace ADODB
             While r.Read()
                 Dim v(r.FieldCount - 1) As Object
                 For i = 0 To r.FieldCount - 1 ' a declared REAL comes as Single: read it as the Double SQLite holds
-                    v(i) = If(r.IsDBNull(i), DBNull.Value, If(r.GetFieldType(i) Is GetType(Single), r.GetDouble(i), r.GetValue(i)))
+                    v(i) = If(r.IsDBNull(i), DBNull.Value, If(r.GetFieldType(i) Is GetType(Single), Real(r, i), r.GetValue(i)))
                 Next
                 rows.Add(v)
             End While
         End Sub
+
+        Private Shared Function Real(r As SqliteDataReader, i As Integer) As Object
+            Try
+                Return r.GetDouble(i)
+            Catch ex As InvalidCastException ' text held in a REAL column comes back as text, as in Access
+                Return r.GetString(i)
+            End Try
+        End Function
 
         Public ReadOnly Property BOF As Boolean
             Get
