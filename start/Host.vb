@@ -64,7 +64,7 @@ Public Module Host
                         If s.Name = p(1) AndAlso CBool(s.Visible) AndAlso s.OnAction <> "" Then Objs(Split(s.OnAction, ".")(0)).CZ(s.Name) : Exit For
                     Next
                 Case "show" : Return Cells(sh.Range(p(1))).TrimEnd()
-                Case "save" : App.ActiveWorkbook.SaveAs(IO.Path.GetFullPath(p(1)))
+                Case "save" : CType(App, Object).ActiveWorkbook.SaveAs(IO.Path.GetFullPath(p(1)))
                 Case "quit" : If Objs("Sheet2").TUIxt(False) Then Return Nothing
             End Select
         Catch ex As Exception
