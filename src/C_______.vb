@@ -99,6 +99,7 @@ Public Class C_批量导入明细
         End If
         ' Attaches to an Excel instance that is already running and writes to its active sheet.
         vbt = GetObject(, "Excel.Application")
+        vbt.EnableEvents = False
         Dim BThs As Integer = DataGridView1.CurrentCell.RowIndex
         With DataGridView1
             For BCX = 0 To .Rows.Count - 1
@@ -143,6 +144,7 @@ Public Class C_批量导入明细
 
             Next
         End With
+        vbt.EnableEvents = True
 
     End Sub
 
