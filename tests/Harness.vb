@@ -61,6 +61,7 @@ Public Module Harness
                 Said.Add(t.GetValue(f))
                 Dim b = buttons.FirstOrDefault(Function(x) x.Text = If(r, "OK"))
                 If b Is Nothing Then b = buttons.FirstOrDefault(Function(x) x.Text = "No")
+                If b Is Nothing Then b = buttons.First()
                 b.PerformClick()
             ElseIf TypeOf r Is Action(Of Form) Then
                 DirectCast(r, Action(Of Form)).Invoke(f)
