@@ -1,4 +1,5 @@
 Public Class A_入库单据
+    Protected LX As String = "入库" '入库/出库 (A_出库单据)
 
     Private Sub A_rkdj_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim pi As System.Reflection.PropertyInfo = DataGridView1.GetType().GetProperty("DoubleBuffered", System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic)
@@ -19,7 +20,7 @@ Public Class A_入库单据
 
     Public Function DX()
         On Error Resume Next
-        Dim mk = New A_入库单据
+        Dim mk As A_入库单据 = Activator.CreateInstance(Me.GetType())
         ZDY_mk.shDx = ""
         mk.ShowDialog()
         Return ZDY_mk.shDx
@@ -41,8 +42,8 @@ Public Class A_入库单据
         On Error GoTo ErrorHandler
         SQL_mk.cn.Open(SQL_mk.strCn)
         cmd.ActiveConnection = SQL_mk.cn
-        Dim Sssr As String = " 单据编号, 单据日期, 往来单位, 入库类别, 入库仓库, 经手人, 单据状态 "
-        cmd.CommandText = " SELECT " & Sssr & " FROM   入库明细  where 单据编号 is not null "
+        Dim Sssr As String = " 单据编号, 单据日期, 往来单位, " & LX & "类别, " & LX & "仓库, 经手人, 单据状态 "
+        cmd.CommandText = " SELECT " & Sssr & " FROM   " & LX & "明细  where 单据编号 is not null "
         If Len(LTrim(RTrim(TextBox1.Text))) <> 0 Then
             cmd.CommandText = cmd.CommandText & "  and  (单据编号  like ? or 往来单位  like ?) "
             For I = 1 To 2
