@@ -1,21 +1,13 @@
 ' Jobs 20 and 21: the inbound (Sheet9) and outbound (Sheet17) document pages, and the rules they rest on.
-Imports Mono.Data.Sqlite
 
 Public Class DocumentTests
     Private ReadOnly Today As String = Format(Date.Now, "yyyyMMdd")
 
     Private Sub Seed(ParamArray sql() As String)
-        Using cn As New SqliteConnection("Data Source=" & IO.Path.Combine(Folder, "Data", "data.mdb"))
-            cn.Open()
-            For Each s In sql.Concat({"INSERT INTO 供货单位 (供货单位, 联系人, 联系电话, 单位地址) VALUES ('甲供货', '张三', '123', '北路')",
+        Exec(sql.Concat({"INSERT INTO 供货单位 (供货单位, 联系人, 联系电话, 单位地址) VALUES ('甲供货', '张三', '123', '北路')",
                 "INSERT INTO 货物信息 (货物编号, 货物名称, 规格型号, 单位, 条码, 入库价, 出库价, 货物分类) VALUES ('G01', '螺丝', 'M3', '个', '690001', 2.5, 4, '五金'), ('G02', '螺母', 'M3', '个', '690002', 1.5, 3, '五金')",
                 "INSERT INTO 仓库信息 (仓库名称) VALUES ('一号库')", "INSERT INTO 入库类别 (类别名称) VALUES ('采购入库')",
-                "INSERT INTO 出库类别 (类别名称) VALUES ('销售出库')", "INSERT INTO 职员信息 (姓名) VALUES ('李四')"})
-                Using cmd As New SqliteCommand(s, cn)
-                    cmd.ExecuteNonQuery()
-                End Using
-            Next
-        End Using
+                "INSERT INTO 出库类别 (类别名称) VALUES ('销售出库')", "INSERT INTO 职员信息 (姓名) VALUES ('李四')"}).ToArray())
     End Sub
 
     Private Shared Function Ctl(f As Form, name As String) As Object
@@ -131,13 +123,11 @@ Public Class DocumentTests
         Fresh() : Seed()
         For Each p In {"Sheet9", "Sheet17"}
             Run("sheet " & p, "click <%添加%>")
-            ' 确定 in the scan window opens the picker, so it is pressed once this answer has returned.
-            Reply(New Action(Of Form)(Sub(f) f.BeginInvoke(New MethodInvoker(
-                Sub()
-                    Ctl(f, "TextBox1").Text = "6900"
-                    Ctl(f, "Button1").PerformClick()
-                    f.Close()
-                End Sub))), Pick("G02"))
+            Reply(New Action(Of Form)(Sub(f)
+                                          Ctl(f, "TextBox1").Text = "6900"
+                                          Ctl(f, "Button1").PerformClick()
+                                          f.Close()
+                                      End Sub), Pick("G02"))
             Run("click <%扫描条码%>")
             Assert.Equal({"G02", "螺母", "1"}, {"D9", "E9", "I9"}.Select(Function(a) CStr(Cell(p, a))))
         Next

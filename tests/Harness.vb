@@ -12,6 +12,7 @@ Public Module Harness
 
     ' Opens a copy of src/workbook through the host (Open makes Data/data.mdb from data.sql) and logs admin in.
     Public Sub Fresh(Optional login As Boolean = True)
+        If Folder IsNot Nothing Then IO.Directory.Delete(Folder, True)
         Folder = IO.Path.Combine(IO.Path.GetTempPath(), "elvivo-test-" & Guid.NewGuid().ToString("N"))
         Copy(IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../src/workbook")), Folder)
         Said.Clear() : Replies.Clear() : Seen.Clear()
@@ -43,7 +44,7 @@ Public Module Harness
     End Function
 
     ' Answers for the next dialogs, in order: a button text ("Yes", "No", "OK") for a message box, a text for an input
-    ' box, or an Action(Of Form) for a form. A dialog with no answer left gets OK (else No), or is closed.
+    ' box, or an Action(Of Form) for a form (dialogs it opens get the next answers). A dialog with no answer left gets OK (else No), or is closed.
     Public Sub Reply(ParamArray r() As Object)
         For Each x In r
             Replies.Enqueue(x)
@@ -63,8 +64,8 @@ Public Module Harness
                 If b Is Nothing Then b = buttons.FirstOrDefault(Function(x) x.Text = "No")
                 If b Is Nothing Then b = buttons.First()
                 b.PerformClick()
-            ElseIf TypeOf r Is Action(Of Form) Then
-                DirectCast(r, Action(Of Form)).Invoke(f)
+            ElseIf TypeOf r Is Action(Of Form) Then ' from the form's own loop: the timer ticks on while it runs
+                f.BeginInvoke(r, f)
             ElseIf TypeOf r Is String Then
                 f.Controls.OfType(Of TextBox)().First().Text = r
                 buttons.First(Function(x) x.Text = "OK").PerformClick()
@@ -72,6 +73,14 @@ Public Module Harness
                 f.Close()
             End If
         Next
+    End Sub
+
+    ' Statements run on the test's database, for data that is only a precondition.
+    Public Sub Exec(ParamArray sql() As String)
+        Using cn As New SqliteConnection("Data Source=" & IO.Path.Combine(Folder, "Data", "data.mdb")), cmd As New SqliteCommand(String.Join(";", sql), cn)
+            cn.Open()
+            cmd.ExecuteNonQuery()
+        End Using
     End Sub
 
     ' The first value a query gives on the test's database.

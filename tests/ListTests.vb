@@ -1,15 +1,7 @@
 ' The tick list pages (jobs 11-18), the rights page (19) and the export of a list (27).
 Imports System.Reflection
-Imports Mono.Data.Sqlite
 
 Public Class ListTests
-    Private Shared Sub Exec(sql As String)
-        Using cn As New SqliteConnection("Data Source=" & IO.Path.Combine(Folder, "Data", "data.mdb")), cmd As New SqliteCommand(sql, cn)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
-
     Private Shared Function Col(sheet As String, c As String, n As Integer) As String()
         Return Enumerable.Range(6, n).Select(Function(r) $"{Cell(sheet, c & r)}").ToArray()
     End Function

@@ -1,32 +1,19 @@
 ' Jobs of the main page (Sheet2, A_sh2) and its dialogs, and the workbook's opening and closing.
-Imports Mono.Data.Sqlite
 
 Public Class MainTests
     Const Refused = "对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", Free = "免费版不能使用此功能，仅供学习、演示。请获取正版授权"
-
-    Private Sub Seed(ParamArray sql() As String)
-        Using cn As New SqliteConnection("Data Source=" & IO.Path.Combine(Folder, "Data", "data.mdb"))
-            cn.Open()
-            For Each s In sql
-                Using cmd As New SqliteCommand(s, cn)
-                    cmd.ExecuteNonQuery()
-                End Using
-            Next
-        End Using
-    End Sub
 
     Private Shared Sub Press(f As Form, text As String)
         f.Controls.OfType(Of Button)().First(Function(b) b.Text = text).PerformClick()
     End Sub
 
-    ' steps: "TextBoxN=text" fills a box, any other text presses that button; run from the form's own message loop,
-    ' as the answering timer does not tick again while it runs (message boxes the steps open are answered then).
+    ' steps: "TextBoxN=text" fills a box, any other text presses that button.
     Private Shared Function Fill(ParamArray steps() As String) As Action(Of Form)
-        Return Sub(f) f.BeginInvoke(New MethodInvoker(Sub()
-                                                          For Each s In steps
-                                                              If s.StartsWith("TextBox") Then f.Controls(Split(s, "=")(0)).Text = Mid(s, InStr(s, "=") + 1) Else Press(f, s)
-                                                          Next
-                                                      End Sub))
+        Return Sub(f)
+                   For Each s In steps
+                       If s.StartsWith("TextBox") Then f.Controls(Split(s, "=")(0)).Text = Mid(s, InStr(s, "=") + 1) Else Press(f, s)
+                   Next
+               End Sub
     End Function
 
     ' A grid picker: the first row, then 确定 (the date picker: today).
@@ -82,7 +69,7 @@ Public Class MainTests
     <Fact>
     Public Sub ViewRightDecidesForOthersNotForAdminAndLoggedOutGoesToLogin()
         Fresh()
-        Seed("INSERT INTO 操作员 (操作员, 密码) SELECT 'bob', 密码 FROM 操作员 WHERE 操作员='admin'",
+        Exec("INSERT INTO 操作员 (操作员, 密码) SELECT 'bob', 密码 FROM 操作员 WHERE 操作员='admin'",
              "INSERT INTO 权限设置 VALUES ('bob', '出货单位', '√', '×', '×', '×', '×', '×', '×', '×', '×'), ('bob', '供货单位', '×', '√', '√', '√', '×', '×', '×', '√', '×')")
         Run("click <%基础资料_A%>", "click <%基础资料_B_供货单位%>")
         Assert.Equal("Sheet4", Active())
@@ -102,7 +89,7 @@ Public Class MainTests
     <Fact>
     Public Sub RemindersCountTheDataAndOpenTheirListsFiltered()
         Fresh()
-        Seed("INSERT INTO 货物信息 (货物编号, 货物名称, 最低库存, 最高库存) VALUES ('G1','甲',10,100), ('G2','乙',0,0), ('G3','丙',1,5), ('G4','丁',10,100)",
+        Exec("INSERT INTO 货物信息 (货物编号, 货物名称, 最低库存, 最高库存) VALUES ('G1','甲',10,100), ('G2','乙',0,0), ('G3','丙',1,5), ('G4','丁',10,100)",
              "INSERT INTO 入库明细 (单据编号, 单据日期, 单据状态, 货物编号, 数量, 金额) VALUES ('R1','2024-01-02','已审核','G1',5,5), ('R1','2024-01-02','已审核','G3',50,50), ('R1','2024-01-02','已审核','G4',50,50), " &
              "('R2','2024-01-03','待审核','G2',7,7), ('R2','2024-01-03','待审核','G1',100,100), ('R3','2024-01-04','待审核','G2',1,1), ('R4','2024-01-04','已作废','G1',1000,1)",
              "INSERT INTO 出库明细 (单据编号, 单据日期, 单据状态, 货物编号, 数量, 金额) VALUES ('C1','2024-01-05','已审核','G3',10,10), ('C2','2024-01-05','待审核','G4',45,45)")
@@ -115,7 +102,7 @@ Public Class MainTests
         Assert.Equal({"Sheet12", "待审核", "R2", "R3", "共查询到2条记录。"}, {Active(), Cell("Sheet12", "B18"), Cell("Sheet12", "E6"), Cell("Sheet12", "E7"), Cell("Sheet12", "A3")})
         Run("sheet Sheet2", "click <%系统提醒_B_出库单待审核%>")
         Assert.Equal({"Sheet18", "C2", "共查询到1条记录。"}, {Active(), Cell("Sheet18", "E6"), Cell("Sheet18", "A3")})
-        Seed("INSERT INTO 入库明细 (单据编号, 单据状态) VALUES ('R5','待审核')")
+        Exec("INSERT INTO 入库明细 (单据编号, 单据状态) VALUES ('R5','待审核')")
         Run("sheet Sheet2", "click <%系统提醒_B_提醒刷新%>")
         Assert.Equal("3", sh("<%系统提醒_B_入库单待审核%>").TextFrame.Characters.Text)
         Assert.Equal({"状态已刷新！"}, Said)
@@ -164,7 +151,7 @@ Public Class MainTests
     <Fact>
     Public Sub InitializationClearsDocumentsSerialsAndJournalOnlyAfterYes()
         Fresh()
-        Seed("INSERT INTO 入库明细 (单据编号) VALUES ('R1')", "INSERT INTO 出库明细 (单据编号) VALUES ('C1')", "INSERT INTO 流水号 VALUES ('2024-01-02','入库单据',3)",
+        Exec("INSERT INTO 入库明细 (单据编号) VALUES ('R1')", "INSERT INTO 出库明细 (单据编号) VALUES ('C1')", "INSERT INTO 流水号 VALUES ('2024-01-02','入库单据',3)",
              "INSERT INTO 货物信息 (货物编号) VALUES ('G1')")
         Const Counts = "SELECT (SELECT count(*) FROM 入库明细) || (SELECT count(*) FROM 出库明细) || (SELECT count(*) FROM 流水号) || (SELECT count(*) FROM 系统日志) || (SELECT count(*) FROM 货物信息)"
         Reply(Fill("初始化", "关闭"), "No")
@@ -180,7 +167,7 @@ Public Class MainTests
     <Fact>
     Public Sub SettingsSaveThePrefixesAndTheNextDocumentUsesThem()
         Fresh()
-        Seed("INSERT INTO 供货单位 (供货单位) VALUES ('甲')", "INSERT INTO 入库类别 (类别名称) VALUES ('采购')", "INSERT INTO 仓库信息 (仓库名称) VALUES ('一号库')",
+        Exec("INSERT INTO 供货单位 (供货单位) VALUES ('甲')", "INSERT INTO 入库类别 (类别名称) VALUES ('采购')", "INSERT INTO 仓库信息 (仓库名称) VALUES ('一号库')",
              "INSERT INTO 货物信息 (货物编号, 货物名称, 入库价) VALUES ('G1','甲',2)")
         Dim loaded = ""
         Reply(New Action(Of Form)(Sub(f)
@@ -225,7 +212,7 @@ Public Class MainTests
     <Fact>
     Public Sub LogOutClearsTheListPagesAndJournalsIt()
         Fresh()
-        Seed("INSERT INTO 供货单位 (供货单位) VALUES ('甲')")
+        Exec("INSERT INTO 供货单位 (供货单位) VALUES ('甲')")
         Run("sheet Sheet4", "type B6 甲", "click <%刷新%>")
         Assert.Equal("甲", Cell("Sheet4", "F6"))
         Menu("注销")

@@ -1,6 +1,5 @@
 ' Jobs 22-26: the inbound and outbound lists (Sheet12, Sheet18), stock query (Sheet20), stock movement (Sheet21) and
 ' stock summary (Sheet22), on documents of several days, warehouses and statuses seeded by SQL.
-Imports Mono.Data.Sqlite
 
 Public Class ReportTests
     ' Goods G1..G4 (min/max 10/100, 0/0, 5/20, 0/10) and documents "入|no|date|warehouse|status|code,qty,amount;...".
@@ -16,10 +15,7 @@ Public Class ReportTests
                 sql &= $"INSERT INTO {t}明细 (单据编号,单据日期,往来单位,{t}类别,{t}仓库,经手人,单据状态,制单人,审核人,货物编号,货物名称,单位,货物分类,单价,数量,金额) SELECT '{f(1)}','{f(2)}','某公司','采购','{f(3)}','张三','{f(4)}','admin',' ',货物编号,货物名称,单位,货物分类,{v(2)}/{v(1)},{v(1)},{v(2)} FROM 货物信息 WHERE 货物编号='{v(0)}';"
             Next
         Next
-        Using cn As New SqliteConnection("Data Source=" & Folder & "/Data/data.mdb"), cmd As New SqliteCommand(sql, cn)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-        End Using
+        Exec(sql)
     End Sub
 
     ' Columns (letters) of rows r1..r2 of a sheet: "a,b | a,b".
