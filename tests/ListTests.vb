@@ -27,6 +27,8 @@ Public Class ListTests
         Dim pack = Type.GetType("elvivo.SQL_mk, elvivo").GetMethod("SQL_CHISHENGLONG", BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
         Assert.Equal("Error", pack.Invoke(Nothing, {"插入", "货物编号{W002}|入库价{Sabc}|", "货物信息"}))
         Assert.Equal("请检查！入库价内容中存在非数字格式", Said.Last())
+        Assert.Equal("Error", pack.Invoke(Nothing, {"更新", "单据日期{D2024-13-45}|", "入库明细"}))
+        Assert.Equal("请检查！单据日期内容中存在非日期格式", Said.Last())
         Assert.Equal("INSERT INTO 货物信息 ( 货物编号,入库价)VALUES ('O''K',1.5)", pack.Invoke(Nothing, {"插入", "货物编号{WO'K}|入库价{S1.5}|", "货物信息"}))
     End Sub
 
