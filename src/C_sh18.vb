@@ -449,11 +449,11 @@ Public Class C_sh18
                 If TargetText = "√" Then
                     .Range("D" & i & ":R" & i).Interior.ColorIndex = 0
                     .Cells(i, "D") = ""
-                    Return True
+                    sheets_BeforeDoubleClick = True
                 Else
                     .Range("D" & i & ":R" & i).Interior.ColorIndex = 37
                     .Cells(i, "D") = "√"
-                    Return True
+                    sheets_BeforeDoubleClick = True
                 End If
                 s()
             End If

@@ -72,6 +72,8 @@ Public Class ReportTests
         Run("dbl D5", "click <%删除%>", "click <%作废%>")
         Assert.StartsWith("是否要作废勾选的单据？", Said(2))
         Assert.Equal("已作废,已作废,已作废", Q("SELECT group_concat(单据状态) FROM 出库明细"))
+        Run("dbl D6")
+        Assert.True(Host.App.Sheets("Sheet18").ProtectContents)
         Run("select E6", "click <%查看%>")
         Assert.Equal({"CK.20240103-001", "已作废"}, {Cell("Sheet17", "M2"), Cell("Sheet17", "L5")})
     End Sub
