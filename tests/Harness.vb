@@ -44,7 +44,7 @@ Public Module Harness
     End Function
 
     ' Answers for the next dialogs, in order: a button text ("Yes", "No", "OK") for a message box, a text for an input
-    ' box, or an Action(Of Form) for a form (dialogs it opens get the next answers). A dialog with no answer left gets OK (else No), or is closed.
+    ' box, or an Action(Of Form) for a form (dialogs it opens get the next answers; a message box never takes an Action). A dialog with no answer left gets OK (else No), or is closed.
     Public Sub Reply(ParamArray r() As Object)
         For Each x In r
             Replies.Enqueue(x)
@@ -55,8 +55,8 @@ Public Module Harness
         For Each f In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Visible OrElse Seen.Contains(f) Then Continue For
             Seen.Add(f)
-            Dim r As Object = If(Replies.Count > 0, Replies.Dequeue(), Nothing)
             Dim t = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim r As Object = If(Replies.Count > 0 AndAlso (t Is Nothing OrElse TypeOf Replies.Peek() Is String), Replies.Dequeue(), Nothing)
             Dim buttons = f.Controls.OfType(Of Button)().ToList()
             If t IsNot Nothing Then
                 Said.Add(t.GetValue(f))
