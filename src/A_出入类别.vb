@@ -1,95 +1,14 @@
 Public Class A_出入类别
-
-    Dim LB As String
-    Private vbt
-
-    Private Sub A_crlb_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim pi As System.Reflection.PropertyInfo = DataGridView1.GetType().GetProperty("DoubleBuffered", System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic)
-        pi.SetValue(DataGridView1, True, Nothing)
-        With DataGridView1
-            .SelectionMode = DataGridViewSelectionMode.FullRowSelect
-            .AlternatingRowsDefaultCellStyle.BackColor = Color.Azure
-            .RowTemplate.Height = 25
-            .ReadOnly = True
-            .AllowUserToAddRows = False
-        End With
-        vbt = GetObject(, "Excel.Application")
-        LB = IIf(vbt.ActiveSheet.Name = "Sheet17", "出库类别", "入库类别")
-        Me.Text = LB
-        Shuaxin()
-    End Sub
-
-    Private Sub 关闭_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
-        Me.Dispose()
+    Inherits A_选择
+    Public Sub New()
+        Dim LB As String = IIf(GetObject(, "Excel.Application").ActiveSheet.Name = "Sheet17", "出库类别", "入库类别")
+        Text = LB
+        SQL = " SELECT  ID, 类别名称  FROM   " & LB & "  where ID>0 "
+        CX = {"类别名称"}
+        JG = {"类别名称"}
     End Sub
 
     Public Function DX()
-        On Error Resume Next
-        Dim mk = New A_出入类别
-        ZDY_mk.shDx = ""
-        mk.ShowDialog()
-        Return ZDY_mk.shDx
+        Return New A_出入类别().Xuan()
     End Function
-
-    Sub XZ() '确定
-        On Error Resume Next
-        If DataGridView1.Rows.Count = 0 Then
-            MsgBox("无操作信息！", vbExclamation)
-            Exit Sub
-        End If
-        Dim a As Int32 = DataGridView1.CurrentCell.RowIndex
-        ZDY_mk.shDx = DataGridView1.Rows(a).Cells("类别名称").Value
-        Me.Close()
-    End Sub
-
-    Sub Shuaxin()
-        Dim I, J As Integer, rs As ADODB.Recordset, cmd As New ADODB.Command, a As Object
-        On Error GoTo ErrorHandler
-        SQL_mk.cn.Open(SQL_mk.strCn)
-        cmd.ActiveConnection = SQL_mk.cn
-        cmd.CommandText = " SELECT  ID, 类别名称  FROM   " & LB & "  where ID>0 "
-        If Len(LTrim(RTrim(TextBox1.Text))) <> 0 Then
-            cmd.CommandText = cmd.CommandText & "  and  类别名称  like ? "
-            cmd.Parameters.Append(cmd.CreateParameter("p", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, "%" & TextBox1.Text & "%"))
-        End If
-        rs = cmd.Execute()
-        With DataGridView1
-            .Columns.Clear()
-            .Rows.Clear()
-            For I = 0 To rs.Fields.Count - 1
-                .Columns.Add(rs.Fields(I).Name, rs.Fields(I).Name)
-            Next
-            .Columns("ID").Visible = False
-            If Not rs.EOF Then
-                a = rs.GetRows()
-                .Rows.Add(UBound(a, 2) + 1)
-                For J = 0 To UBound(a, 2)
-                    For I = 0 To UBound(a, 1)
-                        .Rows(J).Cells(I).Value = a(I, J)
-                    Next
-                Next
-            End If
-        End With
-        SQL_mk.cn.Close()
-        Exit Sub
-ErrorHandler:
-        If SQL_mk.cn.State = 1 Then SQL_mk.cn.Close()
-        MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, MsgBoxStyle.Exclamation)
-    End Sub
-
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        XZ()
-    End Sub
-
-    Private Sub DataGridView1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles DataGridView1.DoubleClick
-        XZ()
-    End Sub
-
-    Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
-        Shuaxin()
-    End Sub
-
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        Me.Close()
-    End Sub
 End Class

@@ -1,30 +1,18 @@
 Public Class A_货物信息
-
-    Dim GL As String
-
-    Private Sub A_hwxx_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim pi As System.Reflection.PropertyInfo = DataGridView1.GetType().GetProperty("DoubleBuffered", System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic)
-        pi.SetValue(DataGridView1, True, Nothing)
-        With DataGridView1
-            .SelectionMode = DataGridViewSelectionMode.FullRowSelect
-            .AlternatingRowsDefaultCellStyle.BackColor = Color.Azure
-            .RowTemplate.Height = 25
-            .ReadOnly = True
-            .AllowUserToAddRows = False
-        End With
-        Shuaxin()
+    Inherits A_选择
+    Public Sub New()
+        Text = "货物信息"
+        SQL = " SELECT  货物编号,货物名称,规格型号,单位,条码,货物分类  FROM   货物信息  where ID>0 "
+        GX = {"条码", "货物编号"}
+        CX = {"货物编号", "货物名称", "条码"}
+        JG = {"货物编号"}
     End Sub
 
-    Private Sub 关闭_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
-        Me.Dispose()
-    End Sub
-
+    '页面 A 入库单/出库单, 从第 b 行带入所选货物; c 为过滤 (条码或货物编号)
     Public Function DX(ByVal A As String, ByVal b As Integer, ByVal c As String)
         Dim mk = New A_货物信息
         mk.GL = c
-        ZDY_mk.shDx = ""
-        mk.ShowDialog()
-        If ZDY_mk.shDx <> "" Then
+        If mk.Xuan() <> "" Then
             Select Case A
                 Case "入库单"
                     Dim K As New A_sh9
@@ -36,73 +24,4 @@ Public Class A_货物信息
         End If
         Return ZDY_mk.shDx
     End Function
-
-    Sub XZ() '确定
-        On Error Resume Next
-        If DataGridView1.Rows.Count = 0 Then
-            MsgBox("无操作信息！", vbExclamation)
-            Exit Sub
-        End If
-        Dim a As Int32 = DataGridView1.CurrentCell.RowIndex
-        ZDY_mk.shDx = DataGridView1.Rows(a).Cells("货物编号").Value
-        Me.Close()
-    End Sub
-
-    Sub Shuaxin()
-        Dim I, J As Integer, rs As ADODB.Recordset, cmd As New ADODB.Command, a As Object
-        On Error GoTo ErrorHandler
-        SQL_mk.cn.Open(SQL_mk.strCn)
-        cmd.ActiveConnection = SQL_mk.cn
-        cmd.CommandText = " SELECT  货物编号,货物名称,规格型号,单位,条码,货物分类  FROM   货物信息  where ID>0 "
-        If Len(LTrim(RTrim(GL))) <> 0 Then
-            cmd.CommandText = cmd.CommandText & "  and  (条码  like ? or 货物编号  like ?) "
-            For I = 1 To 2
-                cmd.Parameters.Append(cmd.CreateParameter("g" & I, ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, "%" & GL & "%"))
-            Next
-        End If
-        If Len(LTrim(RTrim(TextBox1.Text))) <> 0 Then
-            cmd.CommandText = cmd.CommandText & "  and  (货物编号  like ? or 货物名称  like ? or 条码  like ?) "
-            For I = 1 To 3
-                cmd.Parameters.Append(cmd.CreateParameter("p" & I, ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, "%" & TextBox1.Text & "%"))
-            Next
-        End If
-        rs = cmd.Execute()
-        With DataGridView1
-            .Columns.Clear()
-            .Rows.Clear()
-            For I = 0 To rs.Fields.Count - 1
-                .Columns.Add(rs.Fields(I).Name, rs.Fields(I).Name)
-            Next
-            If Not rs.EOF Then
-                a = rs.GetRows()
-                .Rows.Add(UBound(a, 2) + 1)
-                For J = 0 To UBound(a, 2)
-                    For I = 0 To UBound(a, 1)
-                        .Rows(J).Cells(I).Value = a(I, J)
-                    Next
-                Next
-            End If
-        End With
-        SQL_mk.cn.Close()
-        Exit Sub
-ErrorHandler:
-        If SQL_mk.cn.State = 1 Then SQL_mk.cn.Close()
-        MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, MsgBoxStyle.Exclamation)
-    End Sub
-
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        XZ()
-    End Sub
-
-    Private Sub DataGridView1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles DataGridView1.DoubleClick
-        XZ()
-    End Sub
-
-    Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
-        Shuaxin()
-    End Sub
-
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        Me.Close()
-    End Sub
 End Class
