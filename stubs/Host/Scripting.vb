@@ -19,6 +19,18 @@ Public Class FileSystemObject
     Public Sub CopyFile(Source As String, Destination As String, Optional OverWriteFiles As Boolean = True)
         Source = Source.Replace("\", "/") : Destination = Destination.Replace("\", "/")
         If Destination.EndsWith("/") Then Destination &= IO.Path.GetFileName(Source)
-        IO.File.Copy(Source, Destination, OverWriteFiles)
+        IO.File.Copy(Find(Source), Find(Destination), OverWriteFiles)
     End Sub
+
+    ' Finds each existing folder and file of the path without regard to case, as the Windows file system does.
+    Private Function Find(p As String) As String
+        Dim d As String = If(p.StartsWith("/"), "/", "")
+        For Each n As String In p.Split({"/"c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim f As String = If(d = "", ".", d), m As String = Nothing
+            If IO.Directory.Exists(f) Then m = IO.Directory.GetFileSystemEntries(f).Select(AddressOf IO.Path.GetFileName).
+                OrderBy(Function(e) e <> n).FirstOrDefault(Function(e) String.Equals(e, n, StringComparison.OrdinalIgnoreCase))
+            d = IO.Path.Combine(d, If(m, n))
+        Next
+        Return d
+    End Function
 End Class
