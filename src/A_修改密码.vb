@@ -35,17 +35,6 @@ ErrInfo:
         MsgBox(" 系统错误 " & Err().Number & " ： " & Err().Description, vbExclamation)
     End Sub
 
-    '带参数执行SQL
-    Private Function ML(ByVal cn As ADODB.Connection, ByVal SQL As String, ByVal ParamArray v() As Object)
-        Dim cmd As New ADODB.Command
-        cmd.ActiveConnection = cn
-        cmd.CommandText = SQL
-        For Each p In v
-            cmd.Parameters.Append(cmd.CreateParameter("p", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, p))
-        Next
-        Return cmd.Execute()
-    End Function
-
     Private Sub Button2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button2.Click
         Me.Close()
     End Sub

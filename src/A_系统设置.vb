@@ -16,12 +16,7 @@ Public Class A_系统设置
         On Error GoTo ErrInfo
         cn.Open(strCn)
         For i = 0 To 1
-            Dim cmd As New ADODB.Command
-            cmd.ActiveConnection = cn
-            cmd.CommandText = "UPDATE 单据前缀 SET 前缀=? WHERE 单据名称=?"
-            cmd.Parameters.Append(cmd.CreateParameter("p", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, If(i = 0, TextBox1.Text, TextBox2.Text)))
-            cmd.Parameters.Append(cmd.CreateParameter("p", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, If(i = 0, "入库单据", "出库单据")))
-            cmd.Execute()
+            ML(cn, "UPDATE 单据前缀 SET 前缀=? WHERE 单据名称=?", If(i = 0, TextBox1.Text, TextBox2.Text), If(i = 0, "入库单据", "出库单据"))
         Next
         cn.Close()
         SQL_mk.Journal("系统设置")

@@ -20,7 +20,6 @@ Public Class C_sh20
         Select Case A
             Case ("<%刷新%>")
                 With vbt.ActiveSheet
-                    Dim cmd As New ADODB.Command
                     If .range("B18").Value <> "" Then FS = " where 库存报警 like ? "
                     S1 = " SELECT 货物编号,sum(数量) as 当前库存, sum(金额) as 库存金额 FROM 入库明细 where 单据状态='已审核' GROUP BY 货物编号"
                     S1 = S1 & " Union ALL SELECT 货物编号,sum(-数量), sum(-金额) FROM 出库明细 where 单据状态='已审核' GROUP BY 货物编号"
@@ -33,10 +32,7 @@ Public Class C_sh20
                     .Range("D6:N" & .UsedRange.Rows.count + 7).Delete()
                     On Error GoTo ErrorHandler
                     cn.Open(strCn)
-                    cmd.ActiveConnection = cn
-                    cmd.CommandText = S2
-                    If FS <> "" Then cmd.Parameters.Append(cmd.CreateParameter("p", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, "%" & CStr(.range("B18").Value) & "%"))
-                    rs = cmd.Execute()
+                    rs = If(FS = "", ML(cn, S2), ML(cn, S2, "%" & CStr(.range("B18").Value) & "%"))
                     For i = 0 To rs.Fields.Count - 1
                         .Cells(5, i + 4) = rs.Fields(i).Name
                     Next

@@ -402,4 +402,15 @@ ErrorHandler:   '错误捕捉
             QuanXian = False
         End If
     End Function
+
+    '带参数执行SQL (v 依次对应 ?)
+    Function ML(ByVal cn As ADODB.Connection, ByVal SQL As String, ByVal ParamArray v() As Object)
+        Dim cmd As New ADODB.Command
+        cmd.ActiveConnection = cn
+        cmd.CommandText = SQL
+        For Each p In v
+            cmd.Parameters.Append(cmd.CreateParameter("p", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, p))
+        Next
+        Return cmd.Execute()
+    End Function
 End Module
