@@ -54,10 +54,10 @@ Partial Public Class A_sh9
 					xz = sheet.Range(Split(qianq, ",")(i)).Row
 					zhong = sheet.Range(Split(qianq, ",")(i)).Rows.count + xz - 1
 					For m = zhong To xz Step -1
-						If sheet.Cells(Targets.Row, 4).Value <> "" And zhong - xz <= 1 Then
+						If sheet.Cells(Targets.Row, 4).Value <> "" And zhong - xz <= 1 And Val(sheet.Cells(Targets.Row, "I").Value) <> 0 Then
 							sheet.Cells(Targets.Row, "H").Value = Val(sheet.Cells(Targets.Row, "J").Value) / Val(sheet.Cells(Targets.Row, "I").Value)
 						End If
-						If sheet.Cells(m, 4).Value <> "" Then
+						If sheet.Cells(m, 4).Value <> "" And Val(sheet.Cells(m, "I").Value) <> 0 Then
 							sheet.Cells(m, "H").Value = Val(sheet.Cells(m, "J").Value) / Val(sheet.Cells(m, "I").Value)
 						End If
 					Next
@@ -82,7 +82,7 @@ Partial Public Class A_sh9
 					For m = zhong To xz Step -1
 						If sheet.Cells(Targets.Row, 4).Value <> "" And zhong - xz <= 1 Then xuanru(sheet.Cells(Targets.Row, 4).Value, Targets.Row, "货物编号")
 						If sheet.Cells(m, 4).Value = "" Then
-							charu = sheet.Range("B65300").End(3).Row - 3
+							charu = sheet.Range("B65300").End(3).Row - 2
 							sheet.Rows(m).Delete()
 							' Each deleted blank row is replaced by one inserted just above the
 							' bottom block, keeping the total row count unchanged.

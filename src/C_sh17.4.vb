@@ -70,10 +70,10 @@ Partial Public Class C_sh17
                         sh_line_min = sh.Range(Split(arrRes, ",")(i)).Row
                         sh_line = sh_line_min + sh.Range(Split(arrRes, ",")(i)).Rows.count - 1
                         For sh_next = sh_line To sh_line_min Step -1
-                            If sh.Cells(Targets.Row, 4).Value <> "" And sh_line - sh_line_min <= 1 Then
+                            If sh.Cells(Targets.Row, 4).Value <> "" And sh_line - sh_line_min <= 1 And Val(sh.Cells(Targets.Row, "I").Value) <> 0 Then
                                 sh.Cells(Targets.Row, "H").Value = Val(sh.Cells(Targets.Row, "J").Value) / Val(sh.Cells(Targets.Row, "I").Value)
                             End If
-                            If sh.Cells(sh_next, 4).Value <> "" Then
+                            If sh.Cells(sh_next, 4).Value <> "" And Val(sh.Cells(sh_next, "I").Value) <> 0 Then
                                 sh.Cells(sh_next, "H").Value = Val(sh.Cells(sh_next, "J").Value) / Val(sh.Cells(sh_next, "I").Value)
                             End If
 
@@ -104,7 +104,7 @@ Partial Public Class C_sh17
                                 ' The last-row position is taken before the delete. Inserting a
                                 ' row there after deleting one keeps the total row count of the
                                 ' list unchanged.
-                                n_last = sh.Range("B65300").End(3).Row - 3
+                                n_last = sh.Range("B65300").End(3).Row - 2
                                 sh.Rows(sh_next).Delete()
                                 sh.Rows(n_last).Insert()
                                 n_del = n_del + 1

@@ -23,9 +23,9 @@ Partial Public Class C_sh17
                 ' consecutive rows.
                 If lX = "条码" Then sShs = " SELECT  *     FROM   货物信息  where 条码 like '%" & Replace(ID, "'", "''") & "%'"
 
-                If SQL_mk.XSQL(sShs, False, Nothing) = False Then     Exit Sub
+                If SQL_mk.XSQL(sShs, False, Nothing) = False Then vbt.EnableEvents = True : Exit Sub
 
-                If TypeName(SQL_mk.arr) = "Nothing" Then Exit Sub
+                If TypeName(SQL_mk.arr) = "Nothing" Then vbt.EnableEvents = True : Exit Sub
 
                 Call SQL_mk.J
 
@@ -41,7 +41,7 @@ Partial Public Class C_sh17
                     ' The boundary is re-read each pass, so every inserted row pushes it down one.
                     If Shhs + H = SheetsN.Range("B65300").End(3).Row - 2 Then
                         '向下增加与上面一行的格式相同的行
-                        SheetsN.Rows(Shhs + 1).Insert()
+                        SheetsN.Rows(Shhs + H + 1).Insert()
                     End If            
                     SheetsN.Cells(Shhs + H, "D").Value = SQL_mk.arr(SQL_mk.ZSQL("货物编号"), H)
                     SheetsN.Cells(Shhs + H, "E").Value = SQL_mk.arr(SQL_mk.ZSQL("货物名称"), H)
