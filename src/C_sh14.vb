@@ -57,7 +57,7 @@ Imports ADODB
                     J()
                     .range("D5") = "全选"
                     .Range("D6:H" & .UsedRange.Rows.count + 7).Delete()
-                    If XSQL(SQL, True, .range("D6")) = False Then Exit Sub
+                    If XSQL(SQL, True, .range("D6")) = False Then s() : Exit Sub
                     With .Range("D5:H" & .Range("E65000").End(3).Row)
                         .Borders.LineStyle = 1
                         .HorizontalAlignment = 3
@@ -112,7 +112,7 @@ Imports ADODB
                     cnnConnection.BeginTrans()
                     For i = 2 To UBound(editxls)
                         If editxls(i, 1) = "√" Then
-                            If CStr(editxls(i, ZDY_mk.Zbt("操作员", TexT))) = "" Then MsgBox("第" & i + 4 & "行操作员是必填项！") : .Cells(i + 4, ZDY_mk.Zbt("操作员", TexT) + 3).Select() : cnnConnection.RollbackTrans() : Exit Sub
+                            If CStr(editxls(i, ZDY_mk.Zbt("操作员", TexT))) = "" Then MsgBox("第" & i + 4 & "行操作员是必填项！") : .Cells(i + 4, ZDY_mk.Zbt("操作员", TexT) + 3).Select() : cnnConnection.RollbackTrans() : cnnConnection.Close() : Exit Sub
                             SQLTXT = ""
                             SQLTXT = SQLTXT & "操作员{W" & editxls(i, ZDY_mk.Zbt("操作员", TexT)) & "}|"
                             SQLTXT = SQLTXT & "密码{W" & EncriptStr(editxls(i, ZDY_mk.Zbt("密码", TexT)), "10") & "}|"
@@ -122,12 +122,12 @@ Imports ADODB
                             Else
                                 SQL = SQL_CHISHENGLONG("更新", SQLTXT, "操作员") & "where  ID=" & Val(editxls(i, 2))
                             End If
-                            If SQL = "Error" Then Exit Sub
+                            If SQL = "Error" Then cnnConnection.RollbackTrans() : cnnConnection.Close() : Exit Sub
                             cnnConnection.Execute(SQL)
                         End If
                     Next
                     If SQL = "" Then
-                        MsgBox("暂无数据可保存！", vbExclamation) : cnnConnection.RollbackTrans() : Exit Sub
+                        MsgBox("暂无数据可保存！", vbExclamation) : cnnConnection.RollbackTrans() : cnnConnection.Close() : Exit Sub
                     End If
 ERROR11:
                     If cnnConnection.Errors.Count = 0 And Err.Number = 0 Then
@@ -138,7 +138,7 @@ ERROR11:
                         MsgBox("保存操作成功！", vbOKOnly + vbInformation)
                         Call CZ("<%刷新%>")
                     Else
-                        cnnConnection.RollbackTrans()
+                        If cnnConnection.State = ObjectStateEnum.adStateOpen Then cnnConnection.RollbackTrans()
                         If cnnConnection.State = ObjectStateEnum.adStateOpen Then cnnConnection.Close()
                         If Err.Number = -2147467259 Then
                             MsgBox(" 与数据库失去链接！无法获取数据", vbExclamation)
@@ -196,8 +196,8 @@ ERROR11:
                     For i = 6 To .Range("E65300").End(3).Row
                         .Range("D" & i & ":H" & i).Interior.ColorIndex = 0
                         .Range("D" & i & ":H" & i).Locked = True
+                        If .Cells(i, "D").Value = "√" Then .Cells(i, "G").Value = EncriptStr(.Cells(i, "G").Value, "10")
                         .Cells(i, "D").Value = ""
-                        .Cells(i, "G").Value = EncriptStr(.Cells(i, "G").Value, "10")
                     Next
                     s()
                     sheets_BeforeDoubleClick = True
@@ -207,9 +207,9 @@ ERROR11:
                     For i = 6 To .Range("E65300").End(3).Row
                         .Range("D" & i & ":H" & i).Interior.ColorIndex = 37
                         .Range("F" & i & ":H" & i).Locked = False
+                        If .Cells(i, "D").Value <> "√" Then .Cells(i, "G").Value = DecriptStr(.Cells(i, "G").Value, "10")
                         .Cells(i, "D").Value = "√"
                         If .Range("F" & i).Value = "admin" Then .Range("F" & i).Locked = True
-                        .Cells(i, "G").Value = DecriptStr(.Cells(i, "G").Value, "10")
                     Next
                     s()
                     sheets_BeforeDoubleClick = True
