@@ -77,7 +77,7 @@ Public Class A_Sh8
                 J()
                 shts.range("D5").Value = "全选"
                 shts.Range("D6" & ":" & "F" & shts.UsedRange.Rows.count + 7).Delete()
-                If XSQL(Sqlstr, True, shts.range("D6")) = False Then Exit Sub
+                If XSQL(Sqlstr, True, shts.range("D6")) = False Then s() : Exit Sub
                 With shts.Range("D5" & ":" & "F" & shts.Range("E65000").End(3).Row)
                     .Borders.LineStyle = 1
                     .HorizontalAlignment = 3
@@ -150,7 +150,7 @@ Public Class A_Sh8
                         ' The message converts the array index to a sheet row, so I=3 is reported
                         ' as row 7.
                         If CStr(crr(I, Zbt("类别名称", X1))) = "" Then
-                            MsgBox("第" & I + 4 & "行类别名称是必填项！") : shts.Cells(I + 4, Zbt("类别名称", X1) + 3).Select() : cn.RollbackTrans() : Exit Sub
+                            MsgBox("第" & I + 4 & "行类别名称是必填项！") : shts.Cells(I + 4, Zbt("类别名称", X1) + 3).Select() : cn.RollbackTrans() : cn.Close() : Exit Sub
                         End If
                         Sqlstr = ""
                         Sqlstr = Sqlstr & "类别名称{W" & crr(I, Zbt("类别名称", X1)) & "}|"
@@ -162,6 +162,8 @@ Public Class A_Sh8
                             strJ = SQL_CHISHENGLONG("更新", Sqlstr, "出库类别") & "where  ID=" & Val(crr(I, 2))
                         End If
                         If strJ = "Error" Then
+                            cn.RollbackTrans()
+                            cn.Close()
                             Exit Sub
                         End If
                         cn.Execute(strJ)
@@ -169,7 +171,7 @@ Public Class A_Sh8
                 Next
                 ' strJ is only set for ticked rows, so it stays empty when nothing is ticked.
                 If strJ = "" Then
-                    MsgBox("暂无数据可保存！", MsgBoxStyle.Exclamation) : cn.RollbackTrans() : Exit Sub
+                    MsgBox("暂无数据可保存！", MsgBoxStyle.Exclamation) : cn.RollbackTrans() : cn.Close() : Exit Sub
                 End If
 ' Both the normal path and any runtime error reach this label. The commit happens only when
 ' neither ADO nor VB recorded an error.
@@ -181,7 +183,7 @@ er:             If cn.Errors.Count = 0 And Err.Number = 0 Then
                     ' Reloading shows the IDs the database gave to newly inserted rows.
                     CZ("<%刷新%>")
                 Else
-                    cn.RollbackTrans()
+                    If cn.State = 1 Then cn.RollbackTrans()
                     If cn.State = 1 Then cn.Close()
                     If Err.Number = -2147467259 Then
                         MsgBox(" 与数据库失去链接！无法获取数据", MsgBoxStyle.Exclamation)

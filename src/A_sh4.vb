@@ -85,6 +85,7 @@ Public Class A_sh4
                 SHT2.range("D5").Value = "全选"
                 SHT2.Range("D6:J" & SHT2.UsedRange.Rows.count + 7).Delete()
                 If XSQL(SSQL, True, SHT2.range("D6")) = False Then
+                    s()
                     Exit Sub
                 End If
                 With SHT2.Range("D5:J" & SHT2.Range("E65000").End(3).Row)
@@ -181,6 +182,7 @@ Public Class A_sh4
                             MsgBox("第" & CStr(I + 4) & "行供货单位是必填项！")
                             SHT3.Cells(I + 4, Zbt("供货单位", SC) + 3).Select()
                             VBcn.RollbackTrans()
+                            VBcn.Close()
                             Exit Sub
                         End If
                         MINGCHEN = ""
@@ -198,6 +200,8 @@ Public Class A_sh4
                             WHER = SQL_CHISHENGLONG("更新", MINGCHEN, "供货单位") & "where  ID=" & Val(BJ(I, 2))
                         End If
                         If WHER = "Error" Then
+                            VBcn.RollbackTrans()
+                            VBcn.Close()
                             Exit Sub
                         End If
                         VBcn.Execute(WHER)
@@ -207,6 +211,7 @@ Public Class A_sh4
                 If WHER = "" Then
                     MsgBox("暂无数据可保存！", vbExclamation)
                     VBcn.RollbackTrans()
+                    VBcn.Close()
                     Exit Sub
                 End If
 cuowu:
@@ -220,7 +225,7 @@ cuowu:
                     ' ticks.
                     CZ("<%刷新%>")
                 Else
-                    VBcn.RollbackTrans()
+                    If VBcn.State = 1 Then VBcn.RollbackTrans()
                     If VBcn.State = 1 Then VBcn.Close()
                     If Err.Number = -2147467259 Then
                         MsgBox(" 与数据库失去链接！无法获取数据", vbExclamation)

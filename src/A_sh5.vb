@@ -134,6 +134,7 @@ Public Class A_sh5
                     Dcell.Range("D6:P" & Dcell.UsedRange.Rows.count + 7).Delete
 
                     If SQL_mk.XSQL(Int_biao, True, Dcell.range("D6")) = False Then
+                        SQL_mk.s()
                         Exit Sub
                     End If
                     ' Column E (ID) marks the last result row.
@@ -228,6 +229,7 @@ Public Class A_sh5
                                 MsgBox("第" & i_temp + 4 & "行货物编号是必填项！")
                                 Dcell.Cells(i_temp + 4, ZDY_mk.Zbt("货物编号", bgbh_ZD) + 3).Select
                                 RS.RollbackTrans()
+                                RS.Close()
                                 Exit Sub
                             End If
                             SQL_temp = ""
@@ -257,6 +259,8 @@ Public Class A_sh5
                             End If
 
                             If SQLtext = "Error" Then
+                                RS.RollbackTrans()
+                                RS.Close()
                                 Exit Sub
                             Else
                                 RS.Execute(SQLtext)
@@ -268,20 +272,21 @@ Public Class A_sh5
                     If SQLtext = "" Then
                         MsgBox("暂无数据可保存！", 48)
                         RS.RollbackTrans() ' 滚消事物
+                        RS.Close()
                         Exit Sub
                     End If
-                    MsgBox("保存操作成功！", 64)
 445445:
                     If RS.Errors.Count = 0 And Err.Number = 0 Then
                         RS.CommitTrans()  '  使更新生效
                         RS.Close()
                         ZDY_mk.RZ = "货物信息编辑保存操作"
                         SQL_mk.Journal(ZDY_mk.RZ)
+                        MsgBox("保存操作成功！", 64)
                         ' Reloads the sheet so inserted rows show the IDs the database gave them.
                         ' Refresh does not ask about edited rows.
                         CZ("<%刷新%>")
                     Else
-                        RS.RollbackTrans()  '出现错误回滚
+                        If RS.State = 1 Then RS.RollbackTrans()  '出现错误回滚
                         If RS.State = 1 Then
                             RS.Close()
                         End If

@@ -92,7 +92,7 @@ Public Class A_sh6
                         .Range("D6:K" & .UsedRange.Rows.count + 7).Delete()
 
 
-                        If SQL_mk.XSQL(cxsql, True, .range("D6")) = False Then Exit Sub
+                        If SQL_mk.XSQL(cxsql, True, .range("D6")) = False Then SQL_mk.s() : Exit Sub
 
                         With .Range("D5:K" & .Range("E65000").End(3).Row)
                             .Borders.LineStyle = 1
@@ -187,6 +187,7 @@ Public Class A_sh6
                                     MsgBox("第" & i + 4 & "行姓名是必填项！")
                                     .Cells(i + 4, ZDY_mk.Zbt("姓名", sheetname) + 3).Select()
                                     conn.RollbackTrans() '事务回滚
+                                    conn.Close()
                                     Exit Sub
                                 End If
                                 zdsql = ""
@@ -207,6 +208,8 @@ Public Class A_sh6
 
 
                                 If bcsql = "Error" Then
+                                    conn.RollbackTrans()
+                                    conn.Close()
                                     Exit Sub
                                 Else
                                     conn.Execute(bcsql) '执行SQL语句
@@ -218,6 +221,7 @@ Public Class A_sh6
                         If bcsql = "" Then
                             MsgBox("暂无数据可保存！", vbExclamation)
                             conn.RollbackTrans() '事务回滚
+                            conn.Close()
                             Exit Sub
                         End If
 
@@ -234,7 +238,7 @@ ET:
 
 
                         Else
-                            conn.RollbackTrans() '事务回滚
+                            If conn.State = 1 Then conn.RollbackTrans() '事务回滚
 
 
                             If conn.State = 1 Then '判断链接是否关闭（关闭为0，打开为1）

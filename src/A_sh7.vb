@@ -77,7 +77,7 @@ Public Class A_sh7
                         SQL_mk.J()
                         .range("D5").Value = "全选"
                         .Range("D6:F" & .UsedRange.Rows.count + 7).Delete()
-                        If SQL_mk.XSQL(kk1, True, .range("D6")) = False Then Exit Sub
+                        If SQL_mk.XSQL(kk1, True, .range("D6")) = False Then SQL_mk.s() : Exit Sub
                         ' Column E (ID) finds the last row because the tick column D comes back
                         ' blank from the query.
                         With .Range("D5:F" & .Range("E65000").End(3).Row)
@@ -164,6 +164,7 @@ Public Class A_sh7
                                     MsgBox("第" & i + 4 & "行类别名称是必填项！")
                                     .Cells(i + 4, ZDY_mk.Zbt("类别名称", Zd) + 3).Select()
                                     cnn.RollbackTrans()
+                                    cnn.Close()
                                     Exit Sub
                                 End If
                                 ZDZ = ""
@@ -176,7 +177,7 @@ Public Class A_sh7
                                 Else
                                     SQL = SQL_mk.SQL_CHISHENGLONG("更新", ZDZ, "入库类别") & "where  ID=" & Val(Shuju(i, 2))
                                 End If
-                                If SQL = "Error" Then Exit Sub
+                                If SQL = "Error" Then cnn.RollbackTrans() : cnn.Close() : Exit Sub
                                 cnn.Execute(SQL)
                             End If
                         Next
@@ -185,6 +186,7 @@ Public Class A_sh7
                         If SQL = "" Then
                             MsgBox("暂无数据可保存！", MsgBoxStyle.Exclamation)
                             cnn.RollbackTrans()
+                            cnn.Close()
                             Exit Sub
                         End If
 ' Both paths reach this label. Normal flow arrives with Err.Number 0 and commits. Any runtime
@@ -202,7 +204,7 @@ BcCw:
                             ' so a second save updates them instead of inserting them again.
                             CZ("<%刷新%>")
                         Else
-                            cnn.RollbackTrans()
+                            If cnn.State = 1 Then cnn.RollbackTrans()
                             If cnn.State = 1 Then cnn.Close()
                             If Err.Number = -2147467259 Then
                                 MsgBox(" 与数据库失去链接！无法获取数据", MsgBoxStyle.Exclamation)

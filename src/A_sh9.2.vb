@@ -313,6 +313,8 @@ Partial Public Class A_sh9
                         dh = SQL_mk.BiaoHao("入库单据", Format(Date.Now.Date, "yyyy-MM-dd"))
                         If dh = "Error" Then
                             MsgBox("单据编号生成失败！", MsgBoxStyle.Exclamation)
+                            cnn.RollbackTrans()
+                            cnn.Close()
                             Exit Sub
                         End If
                     Else
@@ -328,6 +330,7 @@ Partial Public Class A_sh9
                             MsgBox("第" & i + 7 & "行数量等于0！", MsgBoxStyle.OkOnly)
                             .Cells(i + 7, "I").Select()
                             cnn.RollbackTrans()
+                            cnn.Close()
                             Exit Sub
                         Else
                             SQL = ""
@@ -358,13 +361,14 @@ Partial Public Class A_sh9
                             SQL &= "条码{W" & cy(i, ZDY_mk.Zbt("条码", Axr)) & "}|"
                             SQL &= "备注{W" & cy(i, ZDY_mk.Zbt("备注", Axr)) & "}|"
                             Dim str As String = SQL_mk.SQL_CHISHENGLONG("插入", SQL, "入库明细")
-                            If str = "Error" Then Exit Sub
+                            If str = "Error" Then cnn.RollbackTrans() : cnn.Close() : Exit Sub
                             cnn.Execute(str)
                         End If
                     Next
                     If SQL = "" Then
                         MsgBox("暂无数据可保存！", MsgBoxStyle.Exclamation)
                         cnn.RollbackTrans()
+                        cnn.Close()
                         Exit Sub
                     End If
                     SQL_mk.J()
@@ -379,11 +383,11 @@ CW:
                         SQL_mk.Journal(ZDY_mk.RZ)
                         MsgBox("单据[" & dh & "]保存成功!", MsgBoxStyle.Information)
                     ElseIf Err.Number = -2147467259 Then
-                        cnn.RollbackTrans()
+                        If cnn.State = ADODB.ObjectStateEnum.adStateOpen Then cnn.RollbackTrans()
                         If cnn.State = ADODB.ObjectStateEnum.adStateOpen Then cnn.Close()
                         MsgBox(" 与数据库失去链接！无法获取数据", MsgBoxStyle.Exclamation)
                     Else
-                        cnn.RollbackTrans()
+                        If cnn.State = ADODB.ObjectStateEnum.adStateOpen Then cnn.RollbackTrans()
                         If cnn.State = ADODB.ObjectStateEnum.adStateOpen Then cnn.Close()
                         MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, MsgBoxStyle.Exclamation)
                     End If

@@ -90,6 +90,7 @@ Public Class B_Sh10
                     ' Old results are cleared before XSQL writes the new ones from D6.
                     .Range("D6:J" & .UsedRange.Rows.count + 7).Delete()
                     If XSQL(B0, True, .range("D6")) = False Then
+                        s()
                         Exit Sub
                     End If
                     With .Range("D5:J" & .Range("E65000").End(3).Row)
@@ -173,6 +174,7 @@ Public Class B_Sh10
                                 MsgBox("第" & i + 4 & "行出货单位是必填项！")
                                 .Cells(i + 4, Zbt("出货单位", A0) + 3).Select()
                                 ADOCMD.RollbackTrans()
+                                ADOCMD.Close()
                                 Exit Sub
                             End If
                             A4 = ""
@@ -188,7 +190,7 @@ Public Class B_Sh10
                             Else
                                 A3 = SQL_CHISHENGLONG("更新", A4, "出货单位") & "where  ID=" & Val(EXCELH(i, 2))
                             End If
-                            If A3 = "Error" Then Exit Sub
+                            If A3 = "Error" Then ADOCMD.RollbackTrans() : ADOCMD.Close() : Exit Sub
                             ADOCMD.Execute(A3)
                         End If
                     Next
@@ -197,6 +199,7 @@ Public Class B_Sh10
                     If A3 = "" Then
                         MsgBox("暂无数据可保存！", 48)
                         ADOCMD.RollbackTrans()
+                        ADOCMD.Close()
                         Exit Sub
                     End If
 Errpro:
@@ -207,7 +210,7 @@ Errpro:
                         MsgBox("保存操作成功！", 64)
                         CZ("<%刷新%>")
                     Else
-                        ADOCMD.RollbackTrans()
+                        If ADOCMD.State = 1 Then ADOCMD.RollbackTrans()
                         If ADOCMD.State = 1 Then ADOCMD.Close()
                         If Err.Number = -2147467259 Then
                             MsgBox(" 与数据库失去链接！无法获取数据", 48)

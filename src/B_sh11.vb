@@ -121,6 +121,7 @@ Public Class B_sh11
                 SHt.Range("D6:J" & SHt.UsedRange.Rows.count + 7).Delete()
 
                 If XSQL(strssql, True, SHt.range("D6")) = False Then
+                    s()
                     Exit Sub
                 End If
 
@@ -239,6 +240,7 @@ Public Class B_sh11
                             MsgBox("第" & i + 4 & "行仓库名称是必填项！")
                             sh.Cells(i + 4, Zbt("仓库名称", d) + 3).Select()
                             Conn.RollbackTrans()   ' 回滚
+                            Conn.Close()
                             Exit Sub
                         End If
                         sqlIX = ""
@@ -262,6 +264,8 @@ Public Class B_sh11
                             SQL = SQL_CHISHENGLONG("更新", sqlIX, "仓库信息") & "where  ID=" & Val(arr(i, 2))
                         End If
                         If SQL = "Error" Then
+                            Conn.RollbackTrans()
+                            Conn.Close()
                             Exit Sub
                         Else
                             Conn.Execute(SQL)
@@ -275,6 +279,7 @@ Public Class B_sh11
                 If SQL = "" Then
                     MsgBox("暂无数据可保存！", vbExclamation)
                     Conn.RollbackTrans()   ' 回滚
+                    Conn.Close()
                     Exit Sub
                 End If
 ' A normal run also falls through to this label. Commit happens only when neither ADO nor VB has
@@ -292,7 +297,7 @@ Err_Handle:
                     Call CZ("<%刷新%>")
 
                 Else
-                    Conn.RollbackTrans()   ' 回滚
+                    If Conn.State = 1 Then Conn.RollbackTrans()   ' 回滚
                     '此处代码用来回滚事务，实现数据恢复到初始状态
                     If Conn.State = 1 Then Conn.Close()
                     ' This error number is reported as a lost connection; any other error shows

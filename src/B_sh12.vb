@@ -203,7 +203,7 @@ Public Class B_sh12
                     sheet.range("D5") = "全选"  '替换表头勾选栏
                     sheet.Range("D6:R" & sheet.UsedRange.Rows.count + 7).Delete()
 
-                    If SQL_mk.XSQL(s2, True, sheet.range("D6")) = False Then Exit Sub '显示查询的清单
+                    If SQL_mk.XSQL(s2, True, sheet.range("D6")) = False Then SQL_mk.s() : Exit Sub '显示查询的清单
                     ' End(3) from E finds the last document row, because the totals row has
                     ' nothing in E; the +1 takes in the totals row.
                     With sheet.Range("D5:R" & sheet.Range("E65000").End(3).Row + 1)

@@ -134,6 +134,8 @@ Public Class C_批量导入明细
                             ' Passes the unscaled quantity, because Dxuanru applies the multiplier
                             ' itself. A False result stops all remaining ticked rows.
                             If Dxuanru(shengys, Val(DataGridView1.Rows(BCX).Cells("数量").Value), Shhs) = False Then
+                                s()
+                                vbt.EnableEvents = True
                                 Exit Sub
                             End If
                         End If

@@ -107,7 +107,7 @@ Public Class C_sh15
                 DCSQL = "SELECT 页面名称,查看,添加,修改,删除,审核,反审,作废,导出,打印 "
                 DCSQL = DCSQL & "  FROM      权限设置 " & p & " order by  页面名称"
 
-                If XSQL(DCSQL, False, .range("D6")) = False Then Exit Sub
+                If XSQL(DCSQL, False, .range("D6")) = False Then s() : Exit Sub
                 Dim isXZ As Byte
                 ' arr2 column 0 goes to F, so right K of MKarr is arr2 column K-2 and sheet column
                 ' K+4. For example, 查看 is K=4, arr2 column 2, column H.
@@ -260,7 +260,7 @@ Public Class C_sh15
                         ZDSTR = ZDSTR & "操作员{W" & .range("B6").Value & "}|"
 
                         SQLSTR = SQL_CHISHENGLONG("插入", ZDSTR, "权限设置")
-                        If SQLSTR = "Error" Then Exit Sub
+                        If SQLSTR = "Error" Then cnn.RollbackTrans() : cnn.Close() : Exit Sub
                         cnn.Execute(SQLSTR)
                     Next
 
@@ -282,7 +282,7 @@ dal:
                         ' Reloading after the commit shows the rows exactly as they were stored.
                         CZ("<%刷新%>")
                     Else '出错回滚
-                        cnn.RollbackTrans()
+                        If cnn.State = 1 Then cnn.RollbackTrans()
                         If cnn.State = 1 Then
                             cnn.Close()
                         End If

@@ -276,7 +276,7 @@ Partial Public Class C_sh17
                         Dim BD As String
                         If .range("m2").Value = "系统自动生成" Then
                             BD = SQL_mk.BiaoHao("出库单据", Format(Date.Now.Date, "yyyy-MM-dd"))
-                            If BD = "Error" Then MsgBox("单据编号生成失败！", MsgBoxStyle.Exclamation) : Exit Sub
+                            If BD = "Error" Then MsgBox("单据编号生成失败！", MsgBoxStyle.Exclamation) : cnn.RollbackTrans() : cnn.Close() : Exit Sub
                         Else
 
                             BD = .range("m2").Value
@@ -295,7 +295,7 @@ Partial Public Class C_sh17
                             If Val(ARR(I, ZDY_mk.Zbt("数量", a_rr))) = 0 Then
 
                                 MsgBox("第" & I + 7 & "行数量对于0！")
-                                .Cells(I + 7, "I").Select() : cnn.RollbackTrans() : Exit Sub
+                                .Cells(I + 7, "I").Select() : cnn.RollbackTrans() : cnn.Close() : Exit Sub
 
                             End If
 
@@ -338,7 +338,7 @@ Partial Public Class C_sh17
                             G &= "备注{W" & ARR(I, ZDY_mk.Zbt("备注", a_rr)) & "}|"
 
                             DHT = SQL_mk.SQL_CHISHENGLONG("插入", G, "出库明细")
-                            If DHT = "Error" Then Exit Sub
+                            If DHT = "Error" Then cnn.RollbackTrans() : cnn.Close() : Exit Sub
                             cnn.Execute(DHT)
 下一步:
                         Next
@@ -347,6 +347,7 @@ Partial Public Class C_sh17
                         If DHT = "" Then
                             MsgBox("暂无数据可保存！", vbExclamation)
                             cnn.RollbackTrans()
+                            cnn.Close()
                             Exit Sub
                         End If
 
@@ -369,7 +370,7 @@ Partial Public Class C_sh17
                             MsgBox("单据[" & BD & "]保存成功!", vbInformation)
 
                         Else
-                            cnn.RollbackTrans()
+                            If cnn.State = 1 Then cnn.RollbackTrans()
                             If cnn.State = 1 Then
                                 cnn.Close()
                             End If

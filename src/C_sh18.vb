@@ -200,7 +200,7 @@ Public Class C_sh18
                     ' Old rows are removed before new ones are written. The +7 reaches past the
                     ' previous totals row.
                     .Range("D6:R" & .UsedRange.Rows.count + 7).Delete()
-                    If XSQL(SQL, True, .range("D6")) = False Then Exit Sub
+                    If XSQL(SQL, True, .range("D6")) = False Then s() : Exit Sub
                     With .Range("D5:R" & .Range("E65000").End(3).Row + 1)
                         .Borders.LineStyle = 1
                         .HorizontalAlignment = 3

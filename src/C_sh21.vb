@@ -218,7 +218,7 @@ Public Class C_sh21
                         .Range("D6:R" & .UsedRange.Rows.count + 7).Delete()
                         ' Results are written from D6; a False return stops here and leaves the
                         ' sheet cleared.
-                        If XSQL(S2, True, .range("D6")) = False Then Exit Sub
+                        If XSQL(S2, True, .range("D6")) = False Then s() : Exit Sub
                         ' Writes the brr header into row D5, one cell per element of its second
                         ' dimension.
                         .range("D5").Resize(1, UBound(brr, 2) + 1) = brr

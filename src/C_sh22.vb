@@ -198,7 +198,7 @@ Public Class C_sh22
                     ' a shorter result leaves no stale rows.
                     .Range("D6:R" & .UsedRange.Rows.count + 7).Delete()
                     '------------------读取数据到工作表----------------------------------
-                    If SQL_mk.XSQL(result, True, .range("D6")) = False Then Exit Sub
+                    If SQL_mk.XSQL(result, True, .range("D6")) = False Then SQL_mk.s() : Exit Sub
                     ' The header goes in row 5, one column per entry in the second dimension of
                     ' brr. An upper bound of 11 fills twelve cells, D5:O5.
                     .range("D5").Resize(1, UBound(SQL_mk.brr, 2) + 1) = SQL_mk.brr   '写入标题行

@@ -270,6 +270,8 @@ ErrorHandler:
                     With .Sheets(1)
                         If XSQL(DCSQL, True, .Range("A3")) = False Then
                             MsgBox("与数据库请求失败,请重新操作一次！", MsgBoxStyle.Exclamation)
+                            XLAppWB.Close(False)
+                            Exit Function
                         End If
                         '数据库导出
                         For i = 0 To UBound(brr, 2)
@@ -378,7 +380,7 @@ ErrorHandler:   '错误捕捉
             cn.CommitTrans()
             cn.Close()
         Else
-            cn.RollbackTrans()   '执行失败 事物 返回
+            If cn.State = 1 Then cn.RollbackTrans()   '执行失败 事物 返回
             If cn.State = 1 Then cn.Close()
             If Err.Number = -2147467259 Then
                 MsgBox(" 与数据库失去链接！无法获取数据", MsgBoxStyle.Exclamation)
