@@ -25,19 +25,20 @@ Partial Public Class A_sh9
             J()
             For I = 0 To UBound(arr, 2)
                 ' The limit is reread each pass because an inserted row moves it down.
-                If Shhs + I = KY.Range("B65300").End(3).Row - 2 Then KY.Rows(Shhs + I + 1).Insert() '----如果当前在最后一行，则自动插入一行。
+                If Shhs = KY.Range("B65300").End(3).Row - 2 Then KY.Rows(Shhs + 1).Insert() '----如果当前在最后一行，则自动插入一行。
                 '----插入值------
                 '-------开始带入数据-------
-                KY.Cells(Shhs + I, ("D")).Value = arr(ZSQL("货物编号"), I)
-                KY.Cells(Shhs + I, ("E")).Value = arr(ZSQL("货物名称"), I)
-                KY.Cells(Shhs + I, ("F")).Value = arr(ZSQL("规格型号"), I)
-                KY.Cells(Shhs + I, ("G")).Value = arr(ZSQL("单位"), I)
-                KY.Cells(Shhs + I, ("K")).Value = arr(ZSQL("货物分类"), I)
-                KY.Cells(Shhs + I, "L") = arr(ZSQL("条码"), I)
-                KY.Cells(Shhs + I, "I") = 1 '----先录入数量为1。
-                KY.Cells(Shhs + I, ("H")).Value = arr(ZSQL("入库价"), I)
-                KY.Cells(Shhs + I, ("J")).Value = arr(ZSQL("入库价"), I)
-                KY.Cells(Shhs + I, ("M")).Value = arr(ZSQL("备注信息"), I)
+                KY.Cells(Shhs, ("D")).Value = arr(ZSQL("货物编号"), I)
+                KY.Cells(Shhs, ("E")).Value = arr(ZSQL("货物名称"), I)
+                KY.Cells(Shhs, ("F")).Value = arr(ZSQL("规格型号"), I)
+                KY.Cells(Shhs, ("G")).Value = arr(ZSQL("单位"), I)
+                KY.Cells(Shhs, ("K")).Value = arr(ZSQL("货物分类"), I)
+                KY.Cells(Shhs, "L") = arr(ZSQL("条码"), I)
+                KY.Cells(Shhs, "I") = 1 '----先录入数量为1。
+                KY.Cells(Shhs, ("H")).Value = arr(ZSQL("入库价"), I)
+                KY.Cells(Shhs, ("J")).Value = arr(ZSQL("入库价"), I)
+                KY.Cells(Shhs, ("M")).Value = arr(ZSQL("备注信息"), I)
+                Shhs = Shhs + 1
             Next
         End If
         vbt.EnableEvents = True
