@@ -129,7 +129,7 @@ Public Class A_sh2
             End If
             If F = "提醒刷新" Then
                 XTtx()
-                MsgBox("状态已刷新！", 64)
+                MsgBox("状态已刷新！", vbInformation)
                 Exit Sub
             End If
 
@@ -152,14 +152,14 @@ Public Class A_sh2
             End If
             If (F = "操作员" Or F = "修改密码" Or F = "账号管理") And YZMJC(vbt.Sheets("sheet3").range("C2").Value) = False Then
                 If SJK() = "SQL2008" Then
-                    MsgBox("sql server演示版不能设置操作员或密码,除非已获取正版授权！", 48)
+                    MsgBox("sql server演示版不能设置操作员或密码,除非已获取正版授权！", vbExclamation)
                     Exit Sub
                 End If
 
             End If
 
             If QuanXian(F, "查看") = False Then
-                MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                 Exit Sub
             End If
 
@@ -180,7 +180,7 @@ Public Class A_sh2
             End If
             If F = "数据备份" Then '弹出窗体
                 If YZMJC(vbt.Sheets("sheet3").range("C2").Value) = False Then
-                    MsgBox("免费版不能使用此功能，仅供学习、演示。请获取正版授权", 48)
+                    MsgBox("免费版不能使用此功能，仅供学习、演示。请获取正版授权", vbExclamation)
                     Exit Sub
                 End If
                 Dim A As B_数据备份
@@ -190,12 +190,12 @@ Public Class A_sh2
             End If
             If F = "数据还原" Then
                 If YZMJC(vbt.Sheets("sheet3").range("C2").Value) = False Then
-                    MsgBox("免费版不能使用此功能，仅供学习、演示。请获取正版授权", 48)
+                    MsgBox("免费版不能使用此功能，仅供学习、演示。请获取正版授权", vbExclamation)
                     Exit Sub
                 End If
                 ' 4 means Yes/No buttons. The restore overwrites the live database file and cannot
                 ' be undone.
-                If MsgBox("是否进行数据还原操作？" & vbLf & "请慎重操作,建议先进行数据备份,一旦执行将无法恢复！", 4) <> vbYes Then
+                If MsgBox("是否进行数据还原操作？" & vbLf & "请慎重操作,建议先进行数据备份,一旦执行将无法恢复！", vbYesNo) <> vbYes Then
                     Exit Sub
                 End If
                 Dim SrcPath As String, MstPath As String
@@ -229,7 +229,7 @@ Public Class A_sh2
                         objFSO.CopyFile(SrcPath, MstPath)
 
                         SQL_mk.Journal("数据还原")
-                        MsgBox("数据还原成功！,系统重新退出登录", 64)
+                        MsgBox("数据还原成功！,系统重新退出登录", vbInformation)
                         ' After a restore the session is logged out, so no page keeps data from
                         ' the replaced database.
                         Dim A As New A_sh2
@@ -239,7 +239,7 @@ Public Class A_sh2
                 Exit Sub
 123:
 
-                MsgBox("数据还原失败！", 48)
+                MsgBox("数据还原失败！", vbExclamation)
                 Exit Sub
             End If
             Call DKsheet(F)
@@ -249,7 +249,7 @@ Public Class A_sh2
     ''' Returns True only when the user confirms. Clearing C1 logs the user out.
     ''' </summary>
     Public Function TUIxt(ByVal A As Boolean) As Boolean
-        If MsgBox("是否要退出系统？", 4) = vbYes Then
+        If MsgBox("是否要退出系统？", vbYesNo) = vbYes Then
             On Error Resume Next
             vbt = GetObject(, "Excel.Application")
             vbt.Sheets("Sheet3").range("C1").Value = ""
@@ -286,7 +286,7 @@ Public Class A_sh2
 123:
         ' Screen updating is restored on the error path as well.
         vbt.ScreenUpdating = True
-        MsgBox(" 系统错误 " & Err().Number & " ： " & Err().Description, 48)
+        MsgBox(" 系统错误 " & Err().Number & " ： " & Err().Description, vbExclamation)
     End Sub
     ''' <summary>
     ''' Fills the three counters on the active sheet with the number of stock alarms and of

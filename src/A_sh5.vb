@@ -169,13 +169,13 @@ Public Class A_sh5
 
 
                     CZ("<%刷新%>")
-                    MsgBox("查询完成！", 64)
+                    MsgBox("查询完成！", vbInformation)
                     Dcell = Nothing
                 Case "<%添加%>"
                     Dcell = vbt.ActiveSheet
                     '权限相关
                     If SQL_mk.QuanXian(SQL_mk.sheetname(Dcell.Name), Split(Split(A, "<%")(1), "%>")(0)) = False Then
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     Dcell = Nothing
@@ -206,7 +206,7 @@ Public Class A_sh5
                     Dcell = vbt.ActiveSheet
                     '权限相关
                     If SQL_mk.QuanXian(SQL_mk.sheetname(Dcell.Name), Split(Split(A, "<%")(1), "%>")(0)) = False Then
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     'End（权限相关）
@@ -270,7 +270,7 @@ Public Class A_sh5
                     ' SQLtext is set only for ticked rows, so it is still empty when no row was
                     ' ticked.
                     If SQLtext = "" Then
-                        MsgBox("暂无数据可保存！", 48)
+                        MsgBox("暂无数据可保存！", vbExclamation)
                         RS.RollbackTrans() ' 滚消事物
                         RS.Close()
                         Exit Sub
@@ -281,7 +281,7 @@ Public Class A_sh5
                         RS.Close()
                         ZDY_mk.RZ = "货物信息编辑保存操作"
                         SQL_mk.Journal(ZDY_mk.RZ)
-                        MsgBox("保存操作成功！", 64)
+                        MsgBox("保存操作成功！", vbInformation)
                         ' Reloads the sheet so inserted rows show the IDs the database gave them.
                         ' Refresh does not ask about edited rows.
                         CZ("<%刷新%>")
@@ -291,9 +291,9 @@ Public Class A_sh5
                             RS.Close()
                         End If
                         If Err.Number = -2147467259 Then
-                            MsgBox(" 与数据库失去链接！无法获取数据", 48)
+                            MsgBox(" 与数据库失去链接！无法获取数据", vbExclamation)
                         Else
-                            MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, 48)
+                            MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, vbExclamation)
                         End If
                     End If
 
@@ -302,7 +302,7 @@ Public Class A_sh5
                     Dcell = vbt.ActiveSheet
                     '权限相关
                     If SQL_mk.QuanXian(SQL_mk.sheetname(Dcell.Name), Split(Split(A, "<%")(1), "%>")(0)) = False Then
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     Dcell = Nothing
@@ -344,7 +344,7 @@ Public Class A_sh5
                     End If
 
                     If SQL_TempGSID = "" Then
-                        MsgBox("暂无可删除数据！", 48)
+                        MsgBox("暂无可删除数据！", vbExclamation)
                         Exit Sub
                     End If
                     SQL_TempGSID = Mid(SQL_TempGSID, 1, Len(SQL_TempGSID) - 1)
@@ -359,13 +359,13 @@ Public Class A_sh5
                     Dcell = Nothing
                     ZDY_mk.RZ = "货物信息删除操作"
                     SQL_mk.Journal(ZDY_mk.RZ)
-                    MsgBox("删除成功！", 64)
+                    MsgBox("删除成功！", vbInformation)
                 Case "<%导出%>"
 
                     Dcell = vbt.ActiveSheet
                     '权限相关
                     If SQL_mk.QuanXian(SQL_mk.sheetname(Dcell.Name), Split(Split(A, "<%")(1), "%>")(0)) = False Then
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     Dcell = Nothing
@@ -452,7 +452,7 @@ Public Class A_sh5
         Exit Function
 Errmsg:
         SQL_mk.s()
-        MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, 48)
+        MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, vbExclamation)
         Exit Function
     End Function
 

@@ -109,7 +109,7 @@ Public Class A_sh7
                             Next
                         End If
                         CZ("<%刷新%>")
-                        MsgBox("查询完成！", 64)
+                        MsgBox("查询完成！", vbInformation)
                     End With
                 Case "<%添加%>"
                     With vbt.ActiveSheet

@@ -117,7 +117,7 @@ Partial Public Class A_sh9
                 End With
                 With vbt.ActiveSheet
                     If .Shapes(A).Fill.ForeColor.RGB = RGB(139, 139, 122) Then Exit Sub
-                    If MsgBox("是否要审核单据[" & .range("m2").Value & "]？", MsgBoxStyle.YesNo) <> 6 Then Exit Sub
+                    If MsgBox("是否要审核单据[" & .range("m2").Value & "]？", MsgBoxStyle.YesNo) <> vbYes Then Exit Sub
                     SQL &= "审核人{W" & vbt.Sheets("Sheet3").range("C1").Value & "}|"
                     SQL &= "审核时间{X" & SQL_mk.QRf("系统时间") & "}|"
                     SQL &= "单据状态{W已审核}|"
@@ -137,7 +137,7 @@ Partial Public Class A_sh9
                 End With
                 With vbt.ActiveSheet
                     If .Shapes(A).Fill.ForeColor.RGB = RGB(139, 139, 122) Then Exit Sub
-                    If MsgBox("是否要反审单据[" & .range("m2").Value & "]？", MsgBoxStyle.YesNo) <> 6 Then Exit Sub
+                    If MsgBox("是否要反审单据[" & .range("m2").Value & "]？", MsgBoxStyle.YesNo) <> vbYes Then Exit Sub
                     SQL &= "审核人{W }|"
                     SQL &= "审核时间{X}|"
                     SQL &= "单据状态{W待审核}|"
@@ -157,7 +157,7 @@ Partial Public Class A_sh9
                 End With
                 With vbt.ActiveSheet
                     If .Shapes(A).Fill.ForeColor.RGB = RGB(139, 139, 122) Then Exit Sub
-                    If MsgBox("是否要作废单据[" & .range("m2").Value & "]？", MsgBoxStyle.YesNo) <> 6 Then Exit Sub
+                    If MsgBox("是否要作废单据[" & .range("m2").Value & "]？", MsgBoxStyle.YesNo) <> vbYes Then Exit Sub
                     SQL &= "审核人{W" & vbt.Sheets("Sheet3").range("C1").Value & "}|"
                     SQL &= "审核时间{X" & SQL_mk.QRf("系统时间") & "}|"
                     SQL &= "单据状态{W已作废}|"
@@ -177,7 +177,7 @@ Partial Public Class A_sh9
                 End With
                 With vbt.ActiveSheet
                     If .Shapes(A).Fill.ForeColor.RGB = RGB(139, 139, 122) Then Exit Sub
-                    If MsgBox("是否要删除单据[" & .range("m2").Value & "],删除无法恢复？", MsgBoxStyle.YesNo) <> 6 Then Exit Sub
+                    If MsgBox("是否要删除单据[" & .range("m2").Value & "],删除无法恢复？", MsgBoxStyle.YesNo) <> vbYes Then Exit Sub
                     SQL = " " & " delete from 入库明细 where 单据编号 in ('" & Replace(CStr(.range("m2").Value), "'", "''") & "') "
                     If SQL_mk.SSQL(SQL) = False Then Exit Sub
                     ZDY_mk.RZ = "删除入库单[" & .range("m2").Value & "]"
@@ -190,7 +190,7 @@ Partial Public Class A_sh9
                 Dim DH As String = C.DX()
                 If DH = "" Then Exit Sub
                 If vbt.ActiveSheet.Shapes("单据状态").TextFrame.Characters.Text = "编辑状态" Then
-                    If MsgBox("当前您正在编辑状态！,是否继续打开单据[" & DH & "]" & vbLf & "继续系统将清空您当前已经编辑的内容？", MsgBoxStyle.YesNo) <> 6 Then Exit Sub
+                    If MsgBox("当前您正在编辑状态！,是否继续打开单据[" & DH & "]" & vbLf & "继续系统将清空您当前已经编辑的内容？", MsgBoxStyle.YesNo) <> vbYes Then Exit Sub
                 End If
                 ANN("<%添加%>")
                 DJ(DH)

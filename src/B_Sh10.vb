@@ -113,7 +113,7 @@ Public Class B_Sh10
                     If A = "<%查询%>" Then
                         For i = 2 To UBound(EXCELH)
                             If EXCELH(i, 1) = "√" Then
-                                If MsgBox("系统检测到您正在编辑内容,如查询刷新已编辑的内容会被清空,是否继续？", 4) <> 6 Then
+                                If MsgBox("系统检测到您正在编辑内容,如查询刷新已编辑的内容会被清空,是否继续？", vbYesNo) <> vbYes Then
                                     Exit Sub
                                 End If
                                 Exit For
@@ -121,14 +121,14 @@ Public Class B_Sh10
                         Next
                     End If
                     CZ("<%刷新%>")
-                    MsgBox("查询完成！", 64)
+                    MsgBox("查询完成！", vbInformation)
                 End With
             Case "<%添加%>"
 
                 With vbt.ActiveSheet
                     ' For example, "<%添加%>" yields the key "添加".
                     If QuanXian(sheetname(.Name), Split(Split(A, "<%")(1), "%>")(0)) = False Then
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     Dim I0$
@@ -157,7 +157,7 @@ Public Class B_Sh10
 
                 With vbt.ActiveSheet
                     If QuanXian(sheetname(.Name), Split(Split(A, "<%")(1), "%>")(0)) = False Then
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     On Error GoTo Errpro
@@ -197,7 +197,7 @@ Public Class B_Sh10
                     ' A3 stays empty only when no row was ticked. In that case nothing was
                     ' executed and the transaction is rolled back.
                     If A3 = "" Then
-                        MsgBox("暂无数据可保存！", 48)
+                        MsgBox("暂无数据可保存！", vbExclamation)
                         ADOCMD.RollbackTrans()
                         ADOCMD.Close()
                         Exit Sub
@@ -207,15 +207,15 @@ Errpro:
                         ADOCMD.CommitTrans() : ADOCMD.Close()
                         RZ = "出货单位编辑保存操作"
                         Journal(RZ)
-                        MsgBox("保存操作成功！", 64)
+                        MsgBox("保存操作成功！", vbInformation)
                         CZ("<%刷新%>")
                     Else
                         If ADOCMD.State = 1 Then ADOCMD.RollbackTrans()
                         If ADOCMD.State = 1 Then ADOCMD.Close()
                         If Err.Number = -2147467259 Then
-                            MsgBox(" 与数据库失去链接！无法获取数据", 48)
+                            MsgBox(" 与数据库失去链接！无法获取数据", vbExclamation)
                         Else
-                            MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, 48)
+                            MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, vbExclamation)
                         End If
                     End If
                 End With
@@ -223,11 +223,11 @@ Errpro:
 
                 With vbt.ActiveSheet
                     If QuanXian(sheetname(.Name), Split(Split(A, "<%")(1), "%>")(0)) = False Then
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                 End With
-                If MsgBox("是否要删除勾选的内容行？", 4) <> 6 Then Exit Sub
+                If MsgBox("是否要删除勾选的内容行？", vbYesNo) <> vbYes Then Exit Sub
                 For i = 2 To UBound(EXCELH)
                     If EXCELH(i, 1) = "√" Then
                         ' Ticked rows without an ID were never saved, so they are only removed
@@ -253,7 +253,7 @@ Errpro:
                     End If
                 End If
                 ' Sheet rows are removed only after the database delete succeeded.
-                If Flag = "" Then MsgBox("暂无可删除数据！", 48) : Exit Sub
+                If Flag = "" Then MsgBox("暂无可删除数据！", vbExclamation) : Exit Sub
                 With vbt.ActiveSheet
                     J()
                     ZD.delete()
@@ -263,12 +263,12 @@ Errpro:
                 End With
                 RZ = "出货单位删除操作"
                 Journal(RZ)
-                MsgBox("删除成功！", 64)
+                MsgBox("删除成功！", vbInformation)
             Case "<%导出%>"
 
                 With vbt.ActiveSheet
                     If QuanXian(sheetname(.Name), Split(Split(A, "<%")(1), "%>")(0)) = False Then
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                 End With
@@ -340,6 +340,6 @@ Errpro:
         ' s() is called on the error path as well, so an exception part-way through still leaves
         ' it paired with the earlier J().
         s()
-        MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, 48)
+        MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, vbExclamation)
     End Function
 End Class

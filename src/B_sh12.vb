@@ -80,7 +80,7 @@ Public Class B_sh12
                     ' The right name is the text between <% and %>; for example "<%查看%>"
                     ' checks right 查看. Case labels must stay equal to the rights names.
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     sheet = Nothing
@@ -251,13 +251,13 @@ Public Class B_sh12
                     Dim sheet As Object
                     sheet = vbt.ActiveSheet
                     CZ("<%刷新%>")
-                    MsgBox("查询完成！", 64)
+                    MsgBox("查询完成！", vbInformation)
                     sheet = Nothing
                 Case "<%添加%>"
                     Dim sheet As Object
                     sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     sheet = Nothing
@@ -269,7 +269,7 @@ Public Class B_sh12
                     Dim sheet As Object
                     sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     sheet = Nothing
@@ -287,7 +287,7 @@ Public Class B_sh12
                     Dim sheet As Object
                     sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     sheet = Nothing
@@ -325,7 +325,7 @@ Public Class B_sh12
                     Dim sheet As Object
                     sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     sheet = Nothing
@@ -359,7 +359,7 @@ Public Class B_sh12
                     Dim sheet As Object
                     sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     sheet = Nothing
@@ -391,7 +391,7 @@ Public Class B_sh12
                     Dim sheet As Object
                     sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     sheet = Nothing
@@ -437,7 +437,7 @@ Public Class B_sh12
                     Dim sheet As Object
                     sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                     sheet = Nothing

@@ -12,7 +12,7 @@ Public Class B_数据备份
     '备份:data.mdb 复制为 data年月日时分秒.mdb
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button1.Click
         If TextBox1.Text = "" Then
-            MsgBox("请选择备份文件夹！", 48)
+            MsgBox("请选择备份文件夹！", vbExclamation)
             Exit Sub
         End If
         On Error GoTo 123
@@ -20,11 +20,11 @@ Public Class B_数据备份
         Dim MstPath As String = TextBox1.Text & "\data" & Format(Now(), "yyyyMMddHHmmss") & ".mdb"
         FileCopy(vbt.ThisWorkbook.Path & "\Data\data.mdb", MstPath)
         SQL_mk.Journal("数据备份")
-        MsgBox("数据备份成功！" & vbLf & MstPath, 64)
+        MsgBox("数据备份成功！" & vbLf & MstPath, vbInformation)
         Me.Close()
         Exit Sub
 123:
-        MsgBox("数据备份失败！", 48)
+        MsgBox("数据备份失败！", vbExclamation)
     End Sub
 
     Private Sub Button2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button2.Click

@@ -46,7 +46,7 @@ Public Class C_sh21
                         With .range("B6")
                             If Len(LTrim(RTrim(.Value))) <> 0 Then
                                 If Not IsDate(.Value) Then
-                                    MsgBox("起始日期输入格式有误！", 48)
+                                    MsgBox("起始日期输入格式有误！", vbExclamation)
                                     Exit Sub
                                 End If
                                 ' rq2 selects documents dated before the start date, which feed
@@ -59,7 +59,7 @@ Public Class C_sh21
                         With .range("B7")
                             If Len(LTrim(RTrim(.Value))) <> 0 Then
                                 If Not IsDate(.Value) Then
-                                    MsgBox("结束日期输入格式有误！", 48)
+                                    MsgBox("结束日期输入格式有误！", vbExclamation)
                                     Exit Sub
                                 Else
                                     rq3 = rq3 & " and  单据日期<=" & QRf("日期") & Format(CDate(.Value), "yyyy-MM-dd") & QRf("日期")
@@ -240,13 +240,13 @@ Public Class C_sh21
                 Case "<%查询%>"
                     With vbt.ActiveSheet
                         CZ("<%刷新%>")
-                        MsgBox("查询完成！", 64)
+                        MsgBox("查询完成！", vbInformation)
                     End With
                 Case "<%导出%>"
                     With vbt.ActiveSheet
                         ' The permission key is cut from the tag: "<%导出%>" gives "导出", checked
                         ' under 出库单.
-                        If QuanXian("出库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48) : Exit Sub
+                        If QuanXian("出库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation) : Exit Sub
                     End With
                     DaoCexcel(DCSQL, "进销存报表")
             End Select

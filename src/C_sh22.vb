@@ -46,14 +46,14 @@ Public Class C_sh22
                         If Len(LTrim(RTrim(.Text))) <> 0 Then
                             ' An invalid date stops the refresh before the sheet is cleared, so
                             ' the existing report stays as it was.
-                            If Not IsDate(.Text) Then MsgBox("起始日期输入格式有误！", 48) : Exit Sub
+                            If Not IsDate(.Text) Then MsgBox("起始日期输入格式有误！", vbExclamation) : Exit Sub
                             sql1 = " and  单据日期<" & SQL_mk.QRf("日期") & Format(CDate(.Text), "yyyy-MM-dd") & SQL_mk.QRf("日期")
                             sql2 = " and  单据日期>=" & SQL_mk.QRf("日期") & Format(CDate(.Text), "yyyy-MM-dd") & SQL_mk.QRf("日期")
                         End If
                     End With
                     With .Range("B7")
                         If Len(LTrim(RTrim(.Text))) <> 0 Then
-                            If Not IsDate(.Text) Then MsgBox("结束日期输入格式有误！", 48) : Exit Sub
+                            If Not IsDate(.Text) Then MsgBox("结束日期输入格式有误！", vbExclamation) : Exit Sub
                             sql2 = sql2 & " and  单据日期<=" & SQL_mk.QRf("日期") & Format(CDate(.Text), "yyyy-MM-dd") & SQL_mk.QRf("日期")
                             ' Holds the condition for the closing-balance blocks.
                             sql3 = " and  单据日期<=" & SQL_mk.QRf("日期") & Format(CDate(.Text), "yyyy-MM-dd") & SQL_mk.QRf("日期")
@@ -224,14 +224,14 @@ Public Class C_sh22
                 End With
             Case "<%查询%>" '==================================================================================查询开始
                 CZ("<%刷新%>")
-                MsgBox("查询完成！", 64)
+                MsgBox("查询完成！", vbInformation)
             Case "<%导出%>" '==============================================================================导出开始
                 '检查权限,按照出库单的权限判断,因为没找到自定义报表所属的功能模块名称
                 With vbt.ActiveSheet
                     ' Takes the name between "<%" and "%>" in A, so "<%导出%>" gives "导出", and
                     ' checks it against the outbound-document permission.
                     If SQL_mk.QuanXian("出库单", Split(Split(A, "<%", -1, CompareMethod.Binary)(1), "%>", -1, CompareMethod.Binary)(0)) = False Then
-                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", 48)
+                        MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
                 End With
