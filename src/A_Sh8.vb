@@ -142,7 +142,7 @@ Public Class A_Sh8
                 Dim Sqlstr As String
                 Dim strJ As String
                 Dim cn As ADODB.Connection = New ADODB.Connection
-                If cn.State = 0 Then cn.Open(strCn)
+                If cn.State = ObjectStateEnum.adStateClosed Then cn.Open(strCn)
                 cn.BeginTrans()
                 For I = 2 To UBound(crr)
                     If crr(I, 1) = "√" Then
@@ -183,8 +183,8 @@ er:             If cn.Errors.Count = 0 And Err.Number = 0 Then
                     ' Reloading shows the IDs the database gave to newly inserted rows.
                     CZ("<%刷新%>")
                 Else
-                    If cn.State = 1 Then cn.RollbackTrans()
-                    If cn.State = 1 Then cn.Close()
+                    If cn.State = ObjectStateEnum.adStateOpen Then cn.RollbackTrans()
+                    If cn.State = ObjectStateEnum.adStateOpen Then cn.Close()
                     If Err.Number = -2147467259 Then
                         MsgBox(" 与数据库失去链接！无法获取数据", MsgBoxStyle.Exclamation)
                     Else

@@ -171,7 +171,7 @@ Public Class A_sh4
                 ' the check there decides commit or rollback.
                 On Error GoTo cuowu
                 Dim VBcn As New ADODB.Connection
-                If VBcn.State = 0 Then
+                If VBcn.State = ADODB.ObjectStateEnum.adStateClosed Then
                     VBcn.Open(strCn)
                 End If
                 VBcn.BeginTrans()
@@ -225,8 +225,8 @@ cuowu:
                     ' ticks.
                     CZ("<%刷新%>")
                 Else
-                    If VBcn.State = 1 Then VBcn.RollbackTrans()
-                    If VBcn.State = 1 Then VBcn.Close()
+                    If VBcn.State = ADODB.ObjectStateEnum.adStateOpen Then VBcn.RollbackTrans()
+                    If VBcn.State = ADODB.ObjectStateEnum.adStateOpen Then VBcn.Close()
                     If Err.Number = -2147467259 Then
                         MsgBox(" 与数据库失去链接！无法获取数据", vbExclamation)
                     Else

@@ -286,8 +286,8 @@ Public Class A_sh5
                         ' Refresh does not ask about edited rows.
                         CZ("<%刷新%>")
                     Else
-                        If RS.State = 1 Then RS.RollbackTrans()  '出现错误回滚
-                        If RS.State = 1 Then
+                        If RS.State = ObjectStateEnum.adStateOpen Then RS.RollbackTrans()  '出现错误回滚
+                        If RS.State = ObjectStateEnum.adStateOpen Then
                             RS.Close()
                         End If
                         If Err.Number = -2147467259 Then

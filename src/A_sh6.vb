@@ -238,10 +238,10 @@ ET:
 
 
                         Else
-                            If conn.State = 1 Then conn.RollbackTrans() '事务回滚
+                            If conn.State = ADODB.ObjectStateEnum.adStateOpen Then conn.RollbackTrans() '事务回滚
 
 
-                            If conn.State = 1 Then '判断链接是否关闭（关闭为0，打开为1）
+                            If conn.State = ADODB.ObjectStateEnum.adStateOpen Then '判断链接是否关闭（关闭为0，打开为1）
                                 conn.Close()
                             End If
                             If Err.Number = -2147467259 Then

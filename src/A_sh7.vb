@@ -153,7 +153,7 @@ Public Class A_sh7
                         On Error GoTo BcCw
                         Dim ZDZ As String
                         Dim cnn As New ADODB.Connection
-                        If cnn.State = 0 Then cnn.Open(SQL_mk.strCn)
+                        If cnn.State = ADODB.ObjectStateEnum.adStateClosed Then cnn.Open(SQL_mk.strCn)
                         cnn.BeginTrans()
                         For i = 2 To UBound(Shuju)
                             If Shuju(i, 1) = "√" Then
@@ -204,8 +204,8 @@ BcCw:
                             ' so a second save updates them instead of inserting them again.
                             CZ("<%刷新%>")
                         Else
-                            If cnn.State = 1 Then cnn.RollbackTrans()
-                            If cnn.State = 1 Then cnn.Close()
+                            If cnn.State = ADODB.ObjectStateEnum.adStateOpen Then cnn.RollbackTrans()
+                            If cnn.State = ADODB.ObjectStateEnum.adStateOpen Then cnn.Close()
                             If Err.Number = -2147467259 Then
                                 MsgBox(" 与数据库失去链接！无法获取数据", MsgBoxStyle.Exclamation)
                             Else

@@ -31,7 +31,7 @@ Public Class A_修改密码
         Me.Close()
         Exit Sub
 ErrInfo:
-        If cn.State = 1 Then cn.Close()
+        If cn.State = ADODB.ObjectStateEnum.adStateOpen Then cn.Close()
         MsgBox(" 系统错误 " & Err().Number & " ： " & Err().Description, vbExclamation)
     End Sub
 

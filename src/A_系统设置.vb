@@ -24,7 +24,7 @@ Public Class A_系统设置
         Me.Close()
         Exit Sub
 ErrInfo:
-        If cn.State = 1 Then cn.Close()
+        If cn.State = ADODB.ObjectStateEnum.adStateOpen Then cn.Close()
         MsgBox(" 系统错误 " & Err().Number & " ： " & Err().Description, vbExclamation)
     End Sub
 

@@ -83,7 +83,7 @@ Public Class A_选择
         SQL_mk.cn.Close()
         Exit Sub
 ErrorHandler:
-        If SQL_mk.cn.State = 1 Then SQL_mk.cn.Close()
+        If SQL_mk.cn.State = ADODB.ObjectStateEnum.adStateOpen Then SQL_mk.cn.Close()
         MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, MsgBoxStyle.Exclamation)
     End Sub
 

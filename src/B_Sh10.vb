@@ -163,7 +163,7 @@ Public Class B_Sh10
                     On Error GoTo Errpro
                     Dim A3$, A4$
                     Dim ADOCMD As New ADODB.Connection
-                    If ADOCMD.State = 0 Then ADOCMD.Open(strCn)
+                    If ADOCMD.State = ADODB.ObjectStateEnum.adStateClosed Then ADOCMD.Open(strCn)
                     ADOCMD.BeginTrans()
                     ' Starts at 2 to skip the header row of the array.
                     For i = 2 To UBound(EXCELH)
@@ -210,8 +210,8 @@ Errpro:
                         MsgBox("保存操作成功！", vbInformation)
                         CZ("<%刷新%>")
                     Else
-                        If ADOCMD.State = 1 Then ADOCMD.RollbackTrans()
-                        If ADOCMD.State = 1 Then ADOCMD.Close()
+                        If ADOCMD.State = ADODB.ObjectStateEnum.adStateOpen Then ADOCMD.RollbackTrans()
+                        If ADOCMD.State = ADODB.ObjectStateEnum.adStateOpen Then ADOCMD.Close()
                         If Err.Number = -2147467259 Then
                             MsgBox(" 与数据库失去链接！无法获取数据", vbExclamation)
                         Else

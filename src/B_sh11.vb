@@ -297,9 +297,9 @@ Err_Handle:
                     Call CZ("<%刷新%>")
 
                 Else
-                    If Conn.State = 1 Then Conn.RollbackTrans()   ' 回滚
+                    If Conn.State = ADODB.ObjectStateEnum.adStateOpen Then Conn.RollbackTrans()   ' 回滚
                     '此处代码用来回滚事务，实现数据恢复到初始状态
-                    If Conn.State = 1 Then Conn.Close()
+                    If Conn.State = ADODB.ObjectStateEnum.adStateOpen Then Conn.Close()
                     ' This error number is reported as a lost connection; any other error shows
                     ' its number and text.
                     If Err.Number = -2147467259 Then MsgBox(" 与数据库失去链接！无法获取数据", vbExclamation) Else MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, vbExclamation)

@@ -232,7 +232,7 @@ Public Class C_sh15
                     '开启事务处理
                     On Error GoTo dal
                     Dim cnn As New Connection
-                    If cnn.State = 0 Then
+                    If cnn.State = ObjectStateEnum.adStateClosed Then
                         cnn.Open(strCn(), "", "")
                     End If
 
@@ -282,8 +282,8 @@ dal:
                         ' Reloading after the commit shows the rows exactly as they were stored.
                         CZ("<%刷新%>")
                     Else '出错回滚
-                        If cnn.State = 1 Then cnn.RollbackTrans()
-                        If cnn.State = 1 Then
+                        If cnn.State = ObjectStateEnum.adStateOpen Then cnn.RollbackTrans()
+                        If cnn.State = ObjectStateEnum.adStateOpen Then
                             cnn.Close()
                         End If
                         ' This error code is reported to the user as a lost database connection.

@@ -269,7 +269,7 @@ Partial Public Class C_sh17
                         On Error GoTo 结束
 
                         Dim cnn As New ADODB.Connection
-                        If cnn.State = 0 Then
+                        If cnn.State = ADODB.ObjectStateEnum.adStateClosed Then
                             cnn.Open(SQL_mk.strCn)
                         End If
                         cnn.BeginTrans() ' 开始事务
@@ -370,8 +370,8 @@ Partial Public Class C_sh17
                             MsgBox("单据[" & BD & "]保存成功!", vbInformation)
 
                         Else
-                            If cnn.State = 1 Then cnn.RollbackTrans()
-                            If cnn.State = 1 Then
+                            If cnn.State = ADODB.ObjectStateEnum.adStateOpen Then cnn.RollbackTrans()
+                            If cnn.State = ADODB.ObjectStateEnum.adStateOpen Then
                                 cnn.Close()
                             End If
 

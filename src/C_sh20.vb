@@ -55,7 +55,7 @@ Public Class C_sh20
         End Select
         Exit Sub
 ErrorHandler:
-        If cn.State = 1 Then cn.Close()
+        If cn.State = ADODB.ObjectStateEnum.adStateOpen Then cn.Close()
         MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, MsgBoxStyle.Exclamation)
     End Sub
 

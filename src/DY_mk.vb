@@ -40,7 +40,7 @@ Module DY_mk
         End With
         Exit Sub
 ErrorHandler:
-        If cn.State = 1 Then cn.Close()
+        If cn.State = ADODB.ObjectStateEnum.adStateOpen Then cn.Close()
         MsgBox(" 系统错误 " & Err.Number & " ： " & Err.Description, MsgBoxStyle.Exclamation)
     End Sub
 End Module

@@ -120,7 +120,7 @@ Module SQL_mk
         Exit Function
         '如果连接数据库出现错误，则弹出错误代码和错误描述。
 ErrorHandler:
-        If cn.State = 1 Then cn.Close()
+        If cn.State = ObjectStateEnum.adStateOpen Then cn.Close()
         If Err.Number = -2147467259 Then
             MsgBox(" 与数据库失去链接！无法获取数据", MsgBoxStyle.Exclamation)
         Else
@@ -138,7 +138,7 @@ ErrorHandler:
         Exit Function
         '如果连接数据库出现错误，则弹出错误代码和错误描述。
 ErrorHandler:
-        If cn.State = 1 Then cn.Close()
+        If cn.State = ObjectStateEnum.adStateOpen Then cn.Close()
         If Err.Number = -2147467259 Then
             MsgBox(" 与数据库失去链接！无法获取数据", MsgBoxStyle.Exclamation)
         Else
@@ -380,8 +380,8 @@ ErrorHandler:   '错误捕捉
             cn.CommitTrans()
             cn.Close()
         Else
-            If cn.State = 1 Then cn.RollbackTrans()   '执行失败 事物 返回
-            If cn.State = 1 Then cn.Close()
+            If cn.State = ObjectStateEnum.adStateOpen Then cn.RollbackTrans()   '执行失败 事物 返回
+            If cn.State = ObjectStateEnum.adStateOpen Then cn.Close()
             If Err.Number = -2147467259 Then
                 MsgBox(" 与数据库失去链接！无法获取数据", MsgBoxStyle.Exclamation)
             Else
