@@ -38,14 +38,14 @@ Public Class A_sh4
                     End If
                     J()
                     If sht.Cells(I, "D").Value = "√" Then
-                        sht.Range("D" & CStr(I) & ":J" & CStr(I)).Interior.ColorIndex = 0
-                        sht.Range("D" & CStr(I) & ":J" & CStr(I)).Locked = True
+                        sht.Range("D" & I & ":J" & I).Interior.ColorIndex = 0
+                        sht.Range("D" & I & ":J" & I).Locked = True
                         sht.Cells(I, "D").Value = ""
                     Else
                         ' A ticked row is shaded and has only F:J unlocked; D and E stay locked so
                         ' the tick and the ID cannot be typed over.
-                        sht.Range("D" & CStr(I) & ":J" & CStr(I)).Interior.ColorIndex = 37
-                        sht.Range("F" & CStr(I) & ":J" & CStr(I)).Locked = False
+                        sht.Range("D" & I & ":J" & I).Interior.ColorIndex = 37
+                        sht.Range("F" & I & ":J" & I).Locked = False
                         sht.Cells(I, "D").Value = "√"
                     End If
                     s()
@@ -179,7 +179,7 @@ Public Class A_sh4
                     If BJ(I, 1) = "√" Then
                         WHER = ""
                         If CStr(BJ(I, Zbt("供货单位", SC))) = "" Then
-                            MsgBox("第" & CStr(I + 4) & "行供货单位是必填项！")
+                            MsgBox("第" & I + 4 & "行供货单位是必填项！")
                             SHT3.Cells(I + 4, Zbt("供货单位", SC) + 3).Select()
                             VBcn.RollbackTrans()
                             VBcn.Close()
@@ -261,9 +261,9 @@ cuowu:
                         ZF = "true"
                         With vbt.ActiveSheet
                             If SC_Range Is Nothing Then
-                                SC_Range = .range("D" & CStr(I + 4) & ":J" & CStr(I + 4))
+                                SC_Range = .range("D" & I + 4 & ":J" & I + 4)
                             Else
-                                SC_Range = vbt.Union(SC_Range, .range("D" & CStr(I + 4) & ":J" & CStr(I + 4)))
+                                SC_Range = vbt.Union(SC_Range, .range("D" & I + 4 & ":J" & I + 4))
                             End If
                         End With
                     End If
@@ -323,8 +323,8 @@ cuowu:
                     J()
                     .range("D5").Value = "全选"
                     For I = 6 To .Range("E65300").End(3).Row
-                        .Range("D" & CStr(I) & ":J" & CStr(I)).Interior.ColorIndex = 0
-                        .Range("D" & CStr(I) & ":J" & CStr(I)).Locked = True
+                        .Range("D" & I & ":J" & I).Interior.ColorIndex = 0
+                        .Range("D" & I & ":J" & I).Locked = True
                         .Cells(I, "D") = ""
                     Next
                     s()
@@ -333,8 +333,8 @@ cuowu:
                     J()
                     .range("D5").Value = "反选"
                     For I = 6 To .Range("E65300").End(3).Row
-                        .Range("D" & CStr(I) & ":J" & CStr(I)).Interior.ColorIndex = 37
-                        .Range("F" & CStr(I) & ":J" & CStr(I)).Locked = False
+                        .Range("D" & I & ":J" & I).Interior.ColorIndex = 37
+                        .Range("F" & I & ":J" & I).Locked = False
                         .Cells(I, "D") = "√"
                     Next
                     s()
@@ -348,13 +348,13 @@ cuowu:
                 End If
                 J()
                 If TargetText = "√" Then
-                    .Range("D" & CStr(I) & ":J" & CStr(I)).Interior.ColorIndex = 0
-                    .Range("D" & CStr(I) & ":J" & CStr(I)).Locked = True
+                    .Range("D" & I & ":J" & I).Interior.ColorIndex = 0
+                    .Range("D" & I & ":J" & I).Locked = True
                     .Cells(I, "D") = ""
                     sheets_BeforeDoubleClick = True
                 Else
-                    .Range("D" & CStr(I) & ":J" & CStr(I)).Interior.ColorIndex = 37
-                    .Range("F" & CStr(I) & ":J" & CStr(I)).Locked = False
+                    .Range("D" & I & ":J" & I).Interior.ColorIndex = 37
+                    .Range("F" & I & ":J" & I).Locked = False
                     .Cells(I, "D") = "√"
                     sheets_BeforeDoubleClick = True
                 End If

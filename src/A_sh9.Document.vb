@@ -1,6 +1,6 @@
 Partial Public Class A_sh9
     Public Sub DJ(ByVal A As String)
-        vbt = CType(GetObject(, "Excel.Application"), Microsoft.Office.Interop.Excel.Application)
+        vbt = GetObject(, "Excel.Application")
         Dim J
         If vbt.Sheets("Sheet3").range("C1").Value = "" Then
             vbt.Sheets("sheet1").Activate()

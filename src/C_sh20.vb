@@ -32,7 +32,7 @@ Public Class C_sh20
                     .Range("D6:N" & .UsedRange.Rows.count + 7).Delete()
                     On Error GoTo ErrorHandler
                     cn.Open(strCn)
-                    rs = If(FS = "", ML(cn, S2), ML(cn, S2, "%" & CStr(.range("B18").Value) & "%"))
+                    rs = If(FS = "", ML(cn, S2), ML(cn, S2, "%" & .range("B18").Value & "%"))
                     For i = 0 To rs.Fields.Count - 1
                         .Cells(5, i + 4) = rs.Fields(i).Name
                     Next
