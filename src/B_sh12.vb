@@ -91,14 +91,14 @@ Public Class B_sh12
                         MsgBox("请选择需要修改的单据信息！" & vbLf & vbLf & "注:该功能无需勾选,请用鼠标点击需要修改的单据行即可。", vbExclamation)
                         Exit Sub
                     End If
-                    Dim DJL8 As String
+                    Dim 单号 As String
                     ' The document code is read here, before DKsheet is called, while the
                     ' selection still belongs to this list.
-                    DJL8 = q.Range("E" & vbt.Selection.Row).Value
+                    单号 = q.Range("E" & vbt.Selection.Row).Value
                     Call SQL_mk.DKsheet("入库单")
                     Dim pp As A_sh9
                     pp = New A_sh9
-                    pp.DJ(DJL8)
+                    pp.DJ(单号)
                     q = Nothing
                 Case "<%刷新%>"
                     Dim sheet As Object

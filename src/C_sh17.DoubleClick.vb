@@ -19,8 +19,8 @@ Partial Public Class C_sh17
                     ' This flag stays set only while the picker runs. The error handler also
                     ' clears it, so an error in DX cannot leave it stuck.
                     gzbiao = True
-                    Dim xxx2 As New A_货物信息
-                    xxx2.DX("出库单", TargetRow, "")
+                    Dim 货物信息 As New A_货物信息
+                    货物信息.DX("出库单", TargetRow, "")
                     gzbiao = False
                     sheets_BeforeDoubleClick = True
             End Select
