@@ -101,8 +101,6 @@ Public Class A_sh4
                 SHT2.Range("F6").Select()
                 SHT2 = Nothing
             Case "<%查询%>"
-                Dim SHT As Object
-                SHT = vbt.ActiveSheet
                 If A = "<%查询%>" Then
                     ' A ticked row means edits are pending, and a refresh would overwrite them.
                     For I = 2 To UBound(BJ)
@@ -117,7 +115,6 @@ Public Class A_sh4
                 End If
                 CZ("<%刷新%>")
                 MsgBox("查询完成！", vbInformation)
-                SHT = Nothing
             Case "<%添加%>"
                 '验证权限
                 With vbt.ActiveSheet

@@ -151,7 +151,6 @@ Public Class A_sh5
                     Dcell.Range("F6").Select
                     Dcell = Nothing
                 Case "<%查询%>"
-                    Dcell = vbt.ActiveSheet
                     '16，1检测编辑内容算法：
                     If A = "<%查询%>" Then
                         ' Starts at 2 to skip the header row. Only a query asks before discarding
@@ -170,7 +169,6 @@ Public Class A_sh5
 
                     CZ("<%刷新%>")
                     MsgBox("查询完成！", vbInformation)
-                    Dcell = Nothing
                 Case "<%添加%>"
                     Dcell = vbt.ActiveSheet
                     '权限相关

@@ -144,8 +144,6 @@ Public Class B_sh11
 
 
             Case "<%查询%>"
-                Dim SHt As Object
-                SHt = vbt.ActiveSheet
                 If A = "<%查询%>" Then
                     ' Continuing after any marked row is found discards those edits, because the
                     ' refresh reloads the sheet.
@@ -163,7 +161,6 @@ Public Class B_sh11
                 Call Me.CZ("<%刷新%>")
                 MsgBox("查询完成！", vbInformation)
 
-                SHt = Nothing
             Case "<%添加%>"
 
                 Dim SHt As Object

@@ -75,15 +75,12 @@ Public Class B_sh12
                     Next
                     q = Nothing
                 Case "<%查看%>"
-                    Dim sheet As Object
-                    sheet = vbt.ActiveSheet
                     ' The right name is the text between <% and %>; for example "<%查看%>"
                     ' checks right 查看. Case labels must stay equal to the rights names.
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
                         MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
-                    sheet = Nothing
                     Dim q As Object
                     q = vbt.ActiveSheet
                     ' The totals row has an empty E, so this check also rejects it.
@@ -248,31 +245,22 @@ Public Class B_sh12
                     sheet.Range("F6").Select()
                     sheet = Nothing
                 Case "<%查询%>"
-                    Dim sheet As Object
-                    sheet = vbt.ActiveSheet
                     CZ("<%刷新%>")
                     MsgBox("查询完成！", vbInformation)
-                    sheet = Nothing
                 Case "<%添加%>"
-                    Dim sheet As Object
-                    sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
                         MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
-                    sheet = Nothing
                     Call SQL_mk.DKsheet("入库单")
                     Dim p As A_sh9
                     p = New A_sh9
                     p.ANN("<%添加%>")
                 Case "<%打印%>"
-                    Dim sheet As Object
-                    sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
                         MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
-                    sheet = Nothing
                     Dim q As Object
                     q = vbt.ActiveSheet
                     If vbt.Selection.Row < 6 Or q.Range("E" & vbt.Selection.Row).Value = "" Then
@@ -284,13 +272,10 @@ Public Class B_sh12
                     ppp.DX("入库单", q.Range("E" & vbt.Selection.Row).Value)
                     q = Nothing
                 Case "<%作废%>"
-                    Dim sheet As Object
-                    sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
                         MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
-                    sheet = Nothing
                     If MsgBox("是否要作废勾选的单据？" & vbLf & "注：该操作系统只能作废【单据状态为已审核与待审核】的单据" & vbLf & vbLf & "是否继续！", vbYesNo) <> vbYes Then Exit Sub
                     ' Start at 2 to skip the header row of A1.
                     For i = 2 To UBound(A1)
@@ -322,13 +307,10 @@ Public Class B_sh12
                     CZ("<%刷新%>")
                     MsgBox("作废成功！", vbInformation)
                 Case "<%反审%>"
-                    Dim sheet As Object
-                    sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
                         MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
-                    sheet = Nothing
 
                     If MsgBox("是否要反审勾选的单据？" & vbLf & "注：该操作系统只能反审【单据状态为已审核与已作废】的单据" & vbLf & vbLf & "是否继续！", vbYesNo) <> vbYes Then Exit Sub
                     For i = 2 To UBound(A1)
@@ -356,13 +338,10 @@ Public Class B_sh12
                     Call SQL_mk.Journal(RZ)
                     MsgBox("反审成功！", vbInformation)
                 Case "<%审核%>"
-                    Dim sheet As Object
-                    sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
                         MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
-                    sheet = Nothing
 
                     If MsgBox("是否要审核勾选的单据？" & vbLf & "注：该操作系统只能审核【单据状态为待审核与已作废】的单据" & vbLf & vbLf & "是否继续！", vbYesNo) <> vbYes Then Exit Sub
                     For i = 2 To UBound(A1)
@@ -388,13 +367,10 @@ Public Class B_sh12
                     CZ("<%刷新%>")
                     MsgBox("审核成功！", vbInformation)
                 Case "<%删除%>"
-                    Dim sheet As Object
-                    sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
                         MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
-                    sheet = Nothing
                     If MsgBox("是否要删除勾选的单据？" & vbLf & "注：该操作系统只能删除【单据状态为待审核】的单据且无法恢复" & vbLf & vbLf & "是否继续！", vbYesNo) <> vbYes Then Exit Sub
                     Dim rng As Object, rng1 As Object
                     For i = 2 To UBound(A1)
@@ -434,13 +410,10 @@ Public Class B_sh12
                     Call SQL_mk.Journal(RZ)
                     MsgBox("删除成功！", vbInformation)
                 Case "<%导出%>"
-                    Dim sheet As Object
-                    sheet = vbt.ActiveSheet
                     If SQL_mk.QuanXian("入库单", Split(Split(A, "<%")(1), "%>")(0)) = False Then  '权限验证
                         MsgBox("对不起,您暂无权限操作此事务！如有疑问请联系系统管理员。", vbExclamation)
                         Exit Sub
                     End If
-                    sheet = Nothing
                     Call SQL_mk.DaoCexcel(DCSQL, "入库单据")
                     RZ = "导出入库单列表"
                     Call SQL_mk.Journal(RZ)
